@@ -1414,7 +1414,7 @@ Partial Public Class AddinModule
 				Chart.SeriesCollection(WeightCount + 2 + DRCount + DYCount + DXCount + MzCount + SpringRCount + SpringYCount + SpringXCount + LoadYCount + LoadXCount + PyCount + PxCount + NumberOfElements).Values = ChartY
 				Chart.SeriesCollection(WeightCount + 2 + DRCount + DYCount + DXCount + MzCount + SpringRCount + SpringYCount + SpringXCount + LoadYCount + LoadXCount + PyCount + PxCount + NumberOfElements).Format.Line.Weight = 6.0F
 				Chart.SeriesCollection(WeightCount + 2 + DRCount + DYCount + DXCount + MzCount + SpringRCount + SpringYCount + SpringXCount + LoadYCount + LoadXCount + PyCount + PxCount + NumberOfElements).Border.Color = RGB(0, 0, 0)
-				Chart.SeriesCollection(WeightCount + 2 + DRCount + DYCount + DXCount + MzCount + SpringRCount + SpringYCount + SpringXCount + LoadYCount + LoadXCount + PyCount + PxCount + NumberOfElements).MarkerStyle = ExcelApp.xlMarkerStyleSquare
+				Chart.SeriesCollection(WeightCount + 2 + DRCount + DYCount + DXCount + MzCount + SpringRCount + SpringYCount + SpringXCount + LoadYCount + LoadXCount + PyCount + PxCount + NumberOfElements).MarkerStyle = Excel.XlMarkerStyle.xlMarkerStyleSquare
 			End If
 		Next 
 		
@@ -1509,7 +1509,7 @@ Partial Public Class AddinModule
 			.MajorTickMark = CType(-1, Excel.XlTickMark)
 			.MinorTickMark = CType(0, Excel.XlTickMark)
 			.Border.LineStyle = True
-			.ExcelAxisGroup.xlPrimary.Format = False
+			CObj(CategoryAxis).ExcelAxisGroup.xlPrimary.Format = False
 			' The axes extend 10% of PlotSize beyond the node extents. This leaves room for the
 			' load, spring and support symbols drawn outside the frame.
 			.MaximumScale = xmax + 0.1 * PlotSize
@@ -1523,7 +1523,7 @@ Partial Public Class AddinModule
 			.MajorTickMark = CType(-1, Excel.XlTickMark)
 			.MinorTickMark = CType(0, Excel.XlTickMark)
 			.Border.LineStyle = True
-			.ExcelAxisGroup.xlPrimary.Format = False
+			CObj(ValueAxis).ExcelAxisGroup.xlPrimary.Format = False
 			.MaximumScale = ymax + 0.1 * PlotSize
 			.MinimumScale = ymin - 0.1 * PlotSize
 		End With

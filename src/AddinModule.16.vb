@@ -214,7 +214,7 @@ Partial Public Class AddinModule
             myAxis7.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis7.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis7.Border.LineStyle = True
-            myAxis7.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis7).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis8 As Excel.Axis
             myAxis8 = objChdeter.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -223,7 +223,7 @@ Partial Public Class AddinModule
             myAxis8.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis8.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis8.Border.LineStyle = True
-            myAxis8.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis8).ExcelAxisGroup.xlPrimary.Format = False
 
 
             objChdeter.HasLegend = False
@@ -301,7 +301,7 @@ Partial Public Class AddinModule
             myAxis91.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis91.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis91.Border.LineStyle = True
-            myAxis91.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis91).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis92 As Excel.Axis
             myAxis92 = objChdex.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -310,7 +310,7 @@ Partial Public Class AddinModule
             myAxis92.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis92.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis92.Border.LineStyle = True
-            myAxis92.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis92).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdex.HasLegend = False
 
@@ -385,7 +385,7 @@ Partial Public Class AddinModule
             myAxis71.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71.Border.LineStyle = True
-            myAxis71.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82 As Excel.Axis
             myAxis82 = objChdey.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -394,7 +394,7 @@ Partial Public Class AddinModule
             myAxis82.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82.Border.LineStyle = True
-            myAxis82.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdey.HasLegend = False
 
@@ -468,7 +468,7 @@ Partial Public Class AddinModule
             myAxis71a.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71a.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71a.Border.LineStyle = True
-            myAxis71a.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71a).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82a As Excel.Axis
             myAxis82a = objChdea.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -477,7 +477,7 @@ Partial Public Class AddinModule
             myAxis82a.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82a.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82a.Border.LineStyle = True
-            myAxis82a.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82a).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdea.HasLegend = False
 
@@ -552,7 +552,7 @@ Partial Public Class AddinModule
             myAxis71a1.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71a1.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71a1.Border.LineStyle = True
-            myAxis71a1.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71a1).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82a1 As Excel.Axis
             myAxis82a1 = objChdea1.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -561,7 +561,7 @@ Partial Public Class AddinModule
             myAxis82a1.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82a1.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82a1.Border.LineStyle = True
-            myAxis82a1.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82a1).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdea1.HasLegend = False
 
@@ -636,7 +636,7 @@ Partial Public Class AddinModule
             myAxis71ax2.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71ax2.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71ax2.Border.LineStyle = True
-            myAxis71ax2.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71ax2).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82ax2 As Excel.Axis
             myAxis82ax2 = objCheraxix2.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -645,7 +645,7 @@ Partial Public Class AddinModule
             myAxis82ax2.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82ax2.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82ax2.Border.LineStyle = True
-            myAxis82ax2.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82ax2).ExcelAxisGroup.xlPrimary.Format = False
 
             objCheraxix2.HasLegend = False
 
@@ -718,7 +718,7 @@ Partial Public Class AddinModule
             myAxis71a1x.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71a1x.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71a1x.Border.LineStyle = True
-            myAxis71a1x.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71a1x).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82a1x As Excel.Axis
             myAxis82a1x = objChdea1x.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -727,7 +727,7 @@ Partial Public Class AddinModule
             myAxis82a1x.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82a1x.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82a1x.Border.LineStyle = True
-            myAxis82a1x.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82a1x).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdea1x.HasLegend = False
 
@@ -800,7 +800,7 @@ Partial Public Class AddinModule
             myAxis71a1y.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis71a1y.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis71a1y.Border.LineStyle = True
-            myAxis71a1y.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis71a1y).ExcelAxisGroup.xlPrimary.Format = False
 
             Dim myAxis82a1y As Excel.Axis
             myAxis82a1y = objChdea1y.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
@@ -809,7 +809,7 @@ Partial Public Class AddinModule
             myAxis82a1y.MajorTickMark = CType(-1, Excel.XlTickMark)
             myAxis82a1y.MinorTickMark = CType(0, Excel.XlTickMark)
             myAxis82a1y.Border.LineStyle = True
-            myAxis82a1y.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(myAxis82a1y).ExcelAxisGroup.xlPrimary.Format = False
 
             objChdea1y.HasLegend = False
 

@@ -226,14 +226,14 @@ Partial Public Class AddinModule
 
             Axis1.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis1.Border.LineStyle = True
-            Axis1.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis1).ExcelAxisGroup.xlPrimary.Format = False
             Axis2 = Chart1.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis2.HasMajorGridlines = False
             Axis2.HasMinorGridlines = False
             Axis2.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis2.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis2.Border.LineStyle = True
-            Axis2.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis2).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart1.HasLegend = False
             CommandLine = "X-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -322,14 +322,14 @@ Partial Public Class AddinModule
 
             Axis3.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis3.Border.LineStyle = True
-            Axis3.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis3).ExcelAxisGroup.xlPrimary.Format = False
             Axis4 = Chart2.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis4.HasMajorGridlines = False
             Axis4.HasMinorGridlines = False
             Axis4.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis4.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis4.Border.LineStyle = True
-            Axis4.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis4).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart2.HasLegend = False
             CommandLine = "Y-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -411,14 +411,14 @@ Partial Public Class AddinModule
 
             Axis5.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis5.Border.LineStyle = True
-            Axis5.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis5).ExcelAxisGroup.xlPrimary.Format = False
             Axis6 = Chart3.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis6.HasMajorGridlines = False
             Axis6.HasMinorGridlines = False
             Axis6.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis6.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis6.Border.LineStyle = True
-            Axis6.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis6).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart3.HasLegend = False
             CommandLine = "Total Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -500,14 +500,14 @@ Partial Public Class AddinModule
 
             Axis7.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis7.Border.LineStyle = True
-            Axis7.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis7).ExcelAxisGroup.xlPrimary.Format = False
             Axis8 = Chart4.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis8.HasMajorGridlines = False
             Axis8.HasMinorGridlines = False
             Axis8.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis8.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis8.Border.LineStyle = True
-            Axis8.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis8).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart4.HasLegend = False
             CommandLine = "Moment at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -590,14 +590,14 @@ Partial Public Class AddinModule
 
             Axis9.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis9.Border.LineStyle = True
-            Axis9.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis9).ExcelAxisGroup.xlPrimary.Format = False
             Axis10 = Chart5.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis10.HasMajorGridlines = False
             Axis10.HasMinorGridlines = False
             Axis10.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis10.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis10.Border.LineStyle = True
-            Axis10.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis10).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart5.HasLegend = False
             CommandLine = "Shear at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -679,14 +679,14 @@ Partial Public Class AddinModule
 
             Axis11.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis11.Border.LineStyle = True
-            Axis11.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis11).ExcelAxisGroup.xlPrimary.Format = False
             Axis12 = Chart6.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis12.HasMajorGridlines = False
             Axis12.HasMinorGridlines = False
             Axis12.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis12.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis12.Border.LineStyle = True
-            Axis12.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis12).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart6.HasLegend = False
             CommandLine = "Axial Force at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -770,14 +770,14 @@ Partial Public Class AddinModule
 
             Axis13.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis13.Border.LineStyle = True
-            Axis13.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis13).ExcelAxisGroup.xlPrimary.Format = False
             Axis14 = Chart7.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis14.HasMajorGridlines = False
             Axis14.HasMinorGridlines = False
             Axis14.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis14.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis14.Border.LineStyle = True
-            Axis14.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis14).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart7.HasLegend = False
             CommandLine = "(+) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
@@ -860,14 +860,14 @@ Partial Public Class AddinModule
 
             Axis15.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis15.Border.LineStyle = True
-            Axis15.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis15).ExcelAxisGroup.xlPrimary.Format = False
             Axis16 = Chart8.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
             Axis16.HasMajorGridlines = False
             Axis16.HasMinorGridlines = False
             Axis16.MajorTickMark = CType(-1, Excel.XlTickMark)
             Axis16.MinorTickMark = CType(0, Excel.XlTickMark)
             Axis16.Border.LineStyle = True
-            Axis16.ExcelAxisGroup.xlPrimary.Format = False
+            CObj(Axis16).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart8.HasLegend = False
             CommandLine = "(-) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
