@@ -527,9 +527,31 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class Series
         Private ReadOnly _points As New Dictionary(Of Integer, Point)
         Private ReadOnly _labels As New DataLabels
+        Private _xValues, _values As Object
 
+        ''' <summary>Like Excel, a series keeps a copy of the values it is given.</summary>
         Public Property XValues As Object
+            Get
+                Return _xValues
+            End Get
+            Set(value As Object)
+                _xValues = Copied(value)
+            End Set
+        End Property
+
         Public Property Values As Object
+            Get
+                Return _values
+            End Get
+            Set(value As Object)
+                _values = Copied(value)
+            End Set
+        End Property
+
+        Private Shared Function Copied(value As Object) As Object
+            Return If(TypeOf value Is Array, CType(value, Array).Clone(), value)
+        End Function
+
         Public ReadOnly Property Format As New ChartFormat
         Public ReadOnly Property Border As New Border
         Public Property MarkerStyle As Object

@@ -12,4 +12,17 @@ Public Class TemplateTests
         Assert.NotNull(host("C36"))
         Assert.NotNull(host.Sheet.Range("P3").Comment)
     End Sub
+
+    <Fact>
+    Public Sub ReusePromptCancelKeepsSheetNoClearsInput()
+        Dim host As New Host
+        host.Press("Static", Answer.Reply("Yes"))
+        host("C6") = 1
+        host.Press("Modal", Answer.Reply("Cancel"))
+        Assert.Equal("Static 2D Frame Module", host("B3"))
+        Assert.Equal(1.0, host("C6"))
+        host.Press("Modal", Answer.Reply("No"))
+        Assert.Equal("Modal 2D Frame Module", host("B3"))
+        Assert.Null(host("C6"))
+    End Sub
 End Class
