@@ -109,7 +109,7 @@ Partial Public Class AddinModule
         End If
 
         ' see if the Frame module is already loaded
-        If (aRange.Cells(3, 2).value = "Time History 2D Frame Module") Then
+        If (aRange.Cells(3, 2).value = "Time History Excitation 2D Frame Module") Then
             aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
