@@ -1718,8 +1718,9 @@ Partial Public Class AddinModule
         ReDim ModeSel(MassDof, NumSel)
         jj = 0
         For ii = 1 To 5
-            If ModeFlag(ii) = 1 Then
+            If ModeFlag(ii) = 1 Or NumSel = 5 Then
                 jj = jj + 1
+                Freq(jj) = Freq(ii)
                 For nn = 1 To MassDof
                     ModeSel(nn, jj) = ModeShapes(nn, ii)
                 Next
