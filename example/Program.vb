@@ -62,8 +62,8 @@ Module Program
         Next
         Using writer As New StreamWriter(path)
             For r = 1 To lastRow
-                Dim fields = Enumerable.Range(1, lastCol).Select(Function(c) Field(values(r, c)))
-                writer.WriteLine(String.Join(",", fields))
+                Dim row = r
+                writer.WriteLine(String.Join(",", Enumerable.Range(1, lastCol).Select(Function(c) Field(values(row, c)))))
             Next
         End Using
     End Sub
