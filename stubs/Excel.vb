@@ -343,13 +343,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class Font
         Public Property Bold As Object
         Public Property Size As Object
-        Public Property Name As Object
-        Public Property FontStyle As Object
-        Public Property Strikethrough As Object
-        Public Property Superscript As Object
         Public Property Subscript As Object
-        Public Property OutlineFont As Object
-        Public Property Shadow As Object
     End Class
 
     Public Class Interior
@@ -576,8 +570,6 @@ Namespace Microsoft.Office.Interop.Excel
                                         Optional ShowCategoryName As Object = Nothing, Optional ShowValue As Object = Nothing,
                                         Optional ShowPercentage As Object = Nothing, Optional ShowBubbleSize As Object = Nothing,
                                         Optional Separator As Object = Nothing) As Object
-            _labels.ShowCategoryName = ShowCategoryName
-            _labels.ShowValue = ShowValue
             Return True
         End Function
     End Class
@@ -592,8 +584,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class DataLabels
-        Public Property ShowCategoryName As Object
-        Public Property ShowValue As Object
         Public Property Position As Object
         Public ReadOnly Property Format As New ChartFormat
     End Class
