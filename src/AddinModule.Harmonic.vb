@@ -23,9 +23,7 @@ Partial Public Class AddinModule
         Dim nn As Integer
         Dim pp As Integer
         Dim mq As Integer
-        Dim xx As Integer
         Dim sg As Integer
-        Dim pgi As Integer
         Dim RowCtr As Integer
         Dim OutStep As Integer
         Dim NumSeg As Integer
@@ -50,8 +48,6 @@ Partial Public Class AddinModule
         Dim MaxNode As Integer
         Dim MinDofIndex As Integer
         Dim MinNode As Integer
-        Dim lmax1 As Integer
-        Dim ll As Integer
 
         Dim PinNodeNameX As Long
         Dim PinNodeNameXX As Long
@@ -70,10 +66,6 @@ Partial Public Class AddinModule
         Dim MinStressTime As Double
         Dim DampRatio As Double
         Dim DelT As Double
-        Dim AxI As Double
-        Dim AxJ As Double
-        Dim TrI As Double
-        Dim TrJ As Double
         Dim AxialF As Double
         Dim Grav As Double
         Dim MaxDisp As Double
@@ -89,8 +81,6 @@ Partial Public Class AddinModule
         Dim PosL As Double
         Dim StressMinus As Double
         Dim StressPlus As Double
-        Dim RotI As Double
-        Dim RotJ As Double
         Dim TotalTime As Double
 
         Dim Area() As Double
@@ -147,9 +137,10 @@ Partial Public Class AddinModule
         Dim OrdIdx() As Integer
         Dim DofNode() As Integer
         Dim ModeFlag() As Integer
-        Dim ElDof(6) As Integer
+        Dim FreeDof() As Integer
+        Dim MassIdx() As Integer
+        Dim SlaveIdx() As Integer
 
-        Dim ElemK(6, 6) As Double
         Dim KAll(,) As Double
         Dim KOrd(,) As Double
         Dim MassOrd() As Double
@@ -167,8 +158,6 @@ Partial Public Class AddinModule
         Dim Phi(,) As Double
 
         Dim Freq() As Object
-        Dim Kss(,) As Object
-        Dim KssInv(,) As Object
         Dim KCondObj(,) As Object
         Dim ModeShapes(,) As Object
 
@@ -179,53 +168,16 @@ Partial Public Class AddinModule
         Dim lrng As Excel.Range
 
         lrng = Ws.Range("A1")
-        '************************************************************
-        If lrng.Cells(3, 2).Value <> "Harmonic Excitation 2D Frame Module" Then
-            TF3 = "Harmonic Excitation 2D Frame Module template needs to be loaded."
-            Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
-
         ' The same template checks as the time-history solve: row 6 B-J and row 37 B-D numeric,
         ' and the fixed labels in place.
-        TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
-        Style = MsgBoxStyle.OkOnly
-        Bbb = "2D Frame"
-        For ii = 0 To 8
-            If IsNumeric(lrng.Cells(6, 2 + ii).Value) = False Then
-                Within = MsgBox(TF3, Style, Bbb)
-                GoTo 100
-            End If
-        Next
-        For ii = 0 To 2
-            If IsNumeric(lrng.Cells(37, 2 + ii).Value) = False Then
-                Within = MsgBox(TF3, Style, Bbb)
-                GoTo 100
-            End If
-        Next
-        If lrng.Cells(5, 3).Value <> "node i" Or lrng.Cells(3, 16).Value <> "About" Or lrng.Cells(5, 7).Value <> "E" Or lrng.Cells(5, 8).Value <> "I" Or _
-           lrng.Cells(36, 2).Value <> "Node #" Or lrng.Cells(36, 3).Value <> "x" Or lrng.Cells(36, 4).Value <> "y" Then
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
+        If Not SolveTemplateReady(lrng, "Harmonic Excitation 2D Frame Module", 9) Then GoTo 100
 
         '************************************************************
         '*                 CLEAR OLD DATA                           *
         '************************************************************
         ' Non-numeric entries are cleared in the element block (rows 6-35, B-P) and the node
         ' block (rows 37-66, B-P, which here includes the frequency and phase columns O and P).
-        For ii = 0 To 29
-            For nn = 0 To 14
-                If IsNumeric(lrng.Cells(6 + ii, 2 + nn).Value) = False Then
-                    lrng.Cells(6 + ii, 2 + nn).ClearContents()
-                End If
-                If IsNumeric(lrng.Cells(37 + ii, 2 + nn).Value) = False Then
-                    lrng.Cells(37 + ii, 2 + nn).ClearContents()
-                End If
-            Next
-        Next
+        Call ClearNonNumericInput(lrng, 15)
 
         ' As in the time-history solve, Resume Next skips charts that are not present and stays
         ' in force for the rest of the routine.
@@ -240,14 +192,8 @@ Partial Public Class AddinModule
 
         '********************************
         ' Sizes and clears the previous run's results, as the time-history solve does.
-        PinNodeNameX = 0
-        Do While Not IsNothing(lrng.Cells(80, 6 + PinNodeNameX).Value)
-            PinNodeNameX = PinNodeNameX + 1
-        Loop
-        PinNodeNameXX = 0
-        Do While Not IsNothing(lrng.Cells(80 + PinNodeNameXX, 6).Value)
-            PinNodeNameXX = PinNodeNameXX + 1
-        Loop
+        PinNodeNameX = CountFilled(lrng, 80, 6, True)
+        PinNodeNameXX = CountFilled(lrng, 80, 6, False)
         With Ws
             .Range(.Cells(67, 4), .Cells(69 + PinNodeNameXX + 15, 10 + PinNodeNameX)).Clear()
         End With
@@ -259,44 +205,19 @@ Partial Public Class AddinModule
             Next nn
         Next ii
 
-        lmax1 = 100
-        ll = 100
-
         '*************************************************
         ' Row 68: frequency labels in D, F, H, J, L; row 70: extreme headings; rows 71-74:
         ' extreme labels; row 77: output headings. Same texts and notes as the time-history solve.
-        Dim Labels68() As String = {"Freq., Hz", "Mode 1", "Mode 2", "Mode 3", "Mode 4", "Mode 5"}
-        Dim Notes68() As String = {"Modal Frequency, Hz.", "1st Mode, Hz.", "2nd Mode, Hz.", "3rd Mode, Hz.", "4th Mode, Hz.", "5th Mode, Hz."}
-        For ii = 0 To 5
-            If ii = 0 Then nn = 4 Else nn = 3 + 2 * ii
-            lrng.Cells(68, nn).Value = Labels68(ii)
-            lrng.Cells(68, nn).Font.Bold = True
-            lrng.Cells(68, nn).HorizontalAlignment = -4108
-            lrng.Cells(68, nn).ShrinkToFit = True
-            With lrng.Cells(68, nn).AddComment
-                .Visible = False
-                .Shape.TextFrame.Characters.Font.Bold = False
-                .Shape.TextFrame.Characters.Font.Size = 8
-                .Shape.Height = lmax1
-                .Shape.Width = ll
-                .Text(Notes68(ii))
-            End With
-        Next
+        Call WriteFrequencyHeadings(lrng)
 
         Dim Labels70() As String = {"Value", "x", "y", "Time"}
         For ii = 0 To 3
-            lrng.Cells(70, 5 + ii).Value = Labels70(ii)
-            lrng.Cells(70, 5 + ii).Font.Bold = True
-            lrng.Cells(70, 5 + ii).HorizontalAlignment = -4108
-            lrng.Cells(70, 5 + ii).ShrinkToFit = True
+            Call WriteHeading(lrng.Cells(70, 5 + ii), Labels70(ii))
         Next
 
         Dim Labels71() As String = {"Max Stress", "Min Stress", "Max Displ.", "Min Displ."}
         For ii = 0 To 3
-            lrng.Cells(71 + ii, 4).Value = Labels71(ii)
-            lrng.Cells(71 + ii, 4).Font.Bold = True
-            lrng.Cells(71 + ii, 4).HorizontalAlignment = -4108
-            lrng.Cells(71 + ii, 4).ShrinkToFit = True
+            Call WriteHeading(lrng.Cells(71 + ii, 4), Labels71(ii))
         Next
 
         Dim Labels77() As String = {"Time", "Segment #", "x", "y", "del x", "del y", "Moment", "Shear", "Axial", "Stress(+)", "Stress(-)"}
@@ -304,18 +225,7 @@ Partial Public Class AddinModule
                                    "Deflection in the global x-direction.", "Deflection in the global y-direction.", "Moment force at this location.", _
                                    "Shear force at this location.", "Axial force at this location.", "Stress (+) side of the segment.", "Stress (-) side of the segment."}
         For ii = 0 To 10
-            lrng.Cells(77, 5 + ii).Value = Labels77(ii)
-            lrng.Cells(77, 5 + ii).Font.Bold = True
-            lrng.Cells(77, 5 + ii).HorizontalAlignment = -4108
-            lrng.Cells(77, 5 + ii).ShrinkToFit = True
-            With lrng.Cells(77, 5 + ii).AddComment
-                .Visible = False
-                .Shape.TextFrame.Characters.Font.Bold = False
-                .Shape.TextFrame.Characters.Font.Size = 8
-                .Shape.Height = lmax1
-                .Shape.Width = ll
-                .Text(Notes77(ii))
-            End With
+            Call WriteHeading(lrng.Cells(77, 5 + ii), Labels77(ii), Notes77(ii))
         Next
 
         '*************************************************
@@ -327,40 +237,17 @@ Partial Public Class AddinModule
         End If
 
         ' FrameCharts5 shows progress; its CheckBox1 is the cancel flag tested at each checkpoint.
-        UF32 = New FrameCharts5
-        UF32.Show()
-        System.Windows.Forms.Application.DoEvents()
-        UF32.CheckBox1.Checked = False
-
-        UF32.ProgressBar1.Minimum = 0
-        UF32.ProgressBar1.Maximum = 100
-        UF32.ProgressBar1.Step = 1
-        UF32.ProgressBar1.PerformStep()
-
+        UF32 = ShowProgress(1)
         ExcelApp.ScreenUpdating = False
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 1) Then GoTo 100
 
         '***************************************
         ' Element rows are read until column C is blank, at most 30. Density must be > 0 (checked
         ' below), so every element is split into ten segments and writes 11 output rows.
-        RowCtr = 0
-        Do While Not IsNothing(lrng.Cells(6 + RowCtr, 3).Value)
-            RowCtr = RowCtr + 1
-            If RowCtr = 30 Then
-                Exit Do
-            End If
-        Loop
-        NumElem = RowCtr
+        NumElem = CountInputRows(lrng, 6)
         NumSeg = 10 * NumElem
 
-        RowCtr = 0
-        Do Until IsNothing(lrng.Cells(37 + RowCtr, 3).Value) Or RowCtr = 30
-            RowCtr = RowCtr + 1
-        Loop
-        NumNodes = RowCtr
+        NumNodes = CountInputRows(lrng, 37)
         NodeCtr = NumNodes
         ' Each element adds 9 interior nodes.
         NumAllNodes = NumNodes + (NumSeg - NumElem)
@@ -416,108 +303,12 @@ Partial Public Class AddinModule
 
         For ii = 1 To NumElem
             RowCtr = 5 + ii
-            ElNodeI(ii) = lrng.Cells(RowCtr, 3).Value
-            If ElNodeI(ii) <= 0 Then
-                MsgBox("node number i must be > 0")
-                GoTo 100
-            End If
-            If ElNodeI(ii) > NumNodes Then
-                MsgBox("node number not defined")
-                GoTo 100
-            End If
-            ElNodeJ(ii) = lrng.Cells(RowCtr, 5).Value
-            If ElNodeJ(ii) <= 0 Then
-                MsgBox("node number j must be > 0")
-                GoTo 100
-            End If
-            If ElNodeJ(ii) > NumNodes Then
-                MsgBox("node number not defined")
-                GoTo 100
-            End If
-            If ElNodeI(ii) = ElNodeJ(ii) Then
-                MsgBox("node number i must be different then node number j for an element")
-                GoTo 100
-            End If
-            ElLen(ii) = ((NodeX(ElNodeJ(ii)) - NodeX(ElNodeI(ii))) ^ 2 + (NodeY(ElNodeJ(ii)) - NodeY(ElNodeI(ii))) ^ 2) ^ 0.5
-            If ElLen(ii) <= 0 Then
-                MsgBox("element length must be > 0")
-                GoTo 100
-            End If
-            ' cos = (xj - xi)/L and sin = (yj - yi)/L, as the eight cases of the time-history
-            ' solve give.
-            ElCos(ii) = (NodeX(ElNodeJ(ii)) - NodeX(ElNodeI(ii))) / ElLen(ii)
-            ElSin(ii) = (NodeY(ElNodeJ(ii)) - NodeY(ElNodeI(ii))) / ElLen(ii)
-
-            ' A blank or 0 joint type means 2 (moment carrying); 1 releases the moment.
-            If IsNothing(lrng.Cells(RowCtr, 4).Value) Then NodeTypeI(ii) = 0 Else NodeTypeI(ii) = lrng.Cells(RowCtr, 4).Value
-            If NodeTypeI(ii) = 0 Then NodeTypeI(ii) = 2
-            If NodeTypeI(ii) <> 1 And NodeTypeI(ii) <> 2 Then
-                MsgBox("element i node type must be 1 or 2")
-                GoTo 100
-            End If
-            If IsNothing(lrng.Cells(RowCtr, 6).Value) Then NodeTypeJ(ii) = 0 Else NodeTypeJ(ii) = lrng.Cells(RowCtr, 6).Value
-            If NodeTypeJ(ii) = 0 Then NodeTypeJ(ii) = 2
-            If NodeTypeJ(ii) <> 1 And NodeTypeJ(ii) <> 2 Then
-                MsgBox("element j node type must be 1 or 2")
-                GoTo 100
-            End If
-
-            ' Modulus, inertia, area and fibre distances: a blank on the first row is an error, a
-            ' blank on a later row repeats the previous row's value.
-            If IsNothing(lrng.Cells(RowCtr, 7).Value) Then Modulus(ii) = 0 Else Modulus(ii) = lrng.Cells(RowCtr, 7).Value
-            If Modulus(ii) = 0 And ii = 1 Then
-                MsgBox("Modulus input required")
-                GoTo 100
-            End If
-            If Modulus(ii) = 0 Then Modulus(ii) = Modulus(ii - 1)
-            If Modulus(ii) <= 0 Then
-                MsgBox("Modulus must be > 0")
-                GoTo 100
-            End If
-
-            If IsNothing(lrng.Cells(RowCtr, 8).Value) Then Inertia(ii) = 0 Else Inertia(ii) = lrng.Cells(RowCtr, 8).Value
-            If Inertia(ii) = 0 And ii = 1 Then
-                MsgBox("Moment of inertia input required")
-                GoTo 100
-            End If
-            If Inertia(ii) = 0 Then Inertia(ii) = Inertia(ii - 1)
-            If Inertia(ii) <= 0 Then
-                MsgBox("Inertia must be > 0")
-                GoTo 100
-            End If
-
-            If IsNothing(lrng.Cells(RowCtr, 9).Value) Then Area(ii) = 0 Else Area(ii) = lrng.Cells(RowCtr, 9).Value
-            If Area(ii) = 0 And ii = 1 Then
-                MsgBox("Area input required")
-                GoTo 100
-            End If
-            If Area(ii) = 0 Then Area(ii) = Area(ii - 1)
-            If Area(ii) <= 0 Then
-                MsgBox("Area must be > 0")
-                GoTo 100
-            End If
-
-            If IsNothing(lrng.Cells(RowCtr, 11).Value) Then TopFiber(ii) = 0 Else TopFiber(ii) = lrng.Cells(RowCtr, 11).Value
-            If TopFiber(ii) = 0 And ii = 1 Then
-                MsgBox("top fiber distance input required")
-                GoTo 100
-            End If
-            If TopFiber(ii) = 0 Then TopFiber(ii) = TopFiber(ii - 1)
-            If TopFiber(ii) <= 0 Then
-                MsgBox("Fiber distance must be > 0")
-                GoTo 100
-            End If
-
-            If IsNothing(lrng.Cells(RowCtr, 12).Value) Then BotFiber(ii) = 0 Else BotFiber(ii) = lrng.Cells(RowCtr, 12).Value
-            If BotFiber(ii) = 0 And ii = 1 Then
-                MsgBox("bottom fiber distance input required")
-                GoTo 100
-            End If
-            If BotFiber(ii) = 0 Then BotFiber(ii) = BotFiber(ii - 1)
-            If BotFiber(ii) <= 0 Then
-                MsgBox("Fiber distance must be > 0")
-                GoTo 100
-            End If
+            If Not ReadElementEnds(lrng, ii, NumNodes, NodeX, NodeY, ElNodeI, ElNodeJ, ElLen, ElCos, ElSin) Then GoTo 100
+            ' Joint types, modulus, inertia, area and fibre distances: a blank on the first row is
+            ' an error, a blank on a later row repeats the previous row's value.
+            If Not ReadElementSection(lrng, ii, NodeTypeI, NodeTypeJ, Modulus, Inertia, Area) Then GoTo 100
+            If Not ReadRepeatedValue(lrng, ii, 11, TopFiber, "top fiber distance input required", "Fiber distance must be > 0") Then GoTo 100
+            If Not ReadRepeatedValue(lrng, ii, 12, BotFiber, "bottom fiber distance input required", "Fiber distance must be > 0") Then GoTo 100
 
             If IsNothing(lrng.Cells(RowCtr, 10).Value) Then Density(ii) = 0 Else Density(ii) = lrng.Cells(RowCtr, 10).Value
             If Density(ii) <= 0 Then
@@ -543,22 +334,11 @@ Partial Public Class AddinModule
                 SegSin(SegCtr) = ElSin(ii)
                 SegSecModTop(SegCtr) = Inertia(ii) / TopFiber(ii)
                 SegSecModBot(SegCtr) = Inertia(ii) / BotFiber(ii)
-                SegType(SegCtr) = 1
+                Call NumberSegment(jj, ElNodeI(ii), ElNodeJ(ii), NodeTypeI(ii), NodeTypeJ(ii), NodeCtr, SegNodeI(SegCtr), SegNodeJ(SegCtr), SegType(SegCtr))
 
                 If jj = 1 Then
-                    SegNodeI(SegCtr) = ElNodeI(ii)
                     AllX(SegNodeI(SegCtr)) = NodeX(ElNodeI(ii))
                     AllY(SegNodeI(SegCtr)) = NodeY(ElNodeI(ii))
-                    If NodeTypeI(ii) = 1 Then SegType(SegCtr) = 3
-                Else
-                    SegNodeI(SegCtr) = NodeCtr
-                End If
-                If jj = 10 Then
-                    SegNodeJ(SegCtr) = ElNodeJ(ii)
-                    If NodeTypeJ(ii) = 1 Then SegType(SegCtr) = 2
-                Else
-                    NodeCtr = NodeCtr + 1
-                    SegNodeJ(SegCtr) = NodeCtr
                 End If
                 AllX(SegNodeJ(SegCtr)) = AllX(SegNodeI(SegCtr)) + SegDx(SegCtr)
                 AllY(SegNodeJ(SegCtr)) = AllY(SegNodeI(SegCtr)) + SegDy(SegCtr)
@@ -573,31 +353,11 @@ Partial Public Class AddinModule
                 FixY(SegNodeJ(SegCtr)) = -0.123456789
                 FixR(SegNodeJ(SegCtr)) = -0.123456789
 
-                ' Scatters the 6x6 segment matrix into the 3-DOF blocks of both end nodes.
-                Call FrameStiffness(SegEI(SegCtr), SegEA(SegCtr), SegLen(SegCtr), SegCos(SegCtr), SegSin(SegCtr), SegType(SegCtr), ElemK)
-                NodeA = SegNodeI(SegCtr)
-                NodeB = SegNodeJ(SegCtr)
-                ElDof(1) = 3 * NodeA - 2
-                ElDof(2) = 3 * NodeA - 1
-                ElDof(3) = 3 * NodeA
-                ElDof(4) = 3 * NodeB - 2
-                ElDof(5) = 3 * NodeB - 1
-                ElDof(6) = 3 * NodeB
-                For pp = 1 To 6
-                    For nn = 1 To 6
-                        KAll(ElDof(pp), ElDof(nn)) = KAll(ElDof(pp), ElDof(nn)) + ElemK(pp, nn)
-                    Next
-                Next
+                Call AddSegmentStiffness(KAll, SegEI(SegCtr), SegEA(SegCtr), SegLen(SegCtr), SegCos(SegCtr), SegSin(SegCtr), SegType(SegCtr), SegNodeI(SegCtr), SegNodeJ(SegCtr))
             Next jj
         Next ii
 
-        For ii = 1 To 9
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 9) Then GoTo 100
 
         '********************************************************************************
         '   node restraints, loads with their frequency and phase, springs and weights
@@ -612,35 +372,10 @@ Partial Public Class AddinModule
             If Not IsNothing(lrng.Cells(RowCtr, 9).Value) Then LoadY(ii) = lrng.Cells(RowCtr, 9).Value
             If Not IsNothing(lrng.Cells(RowCtr, 15).Value) Then LoadFreq(ii) = lrng.Cells(RowCtr, 15).Value
             If Not IsNothing(lrng.Cells(RowCtr, 16).Value) Then LoadPhase(ii) = lrng.Cells(RowCtr, 16).Value
-            If Not IsNothing(lrng.Cells(RowCtr, 11).Value) Then SpringX(ii) = lrng.Cells(RowCtr, 11).Value
-            If Not IsNothing(lrng.Cells(RowCtr, 12).Value) Then SpringY(ii) = lrng.Cells(RowCtr, 12).Value
-            If Not IsNothing(lrng.Cells(RowCtr, 13).Value) Then SpringR(ii) = lrng.Cells(RowCtr, 13).Value
-            If SpringX(ii) < 0 Or SpringY(ii) < 0 Or SpringR(ii) < 0 Then
-                MsgBox("Spring value must be >= 0")
-                GoTo 100
-            End If
-            If Not IsNothing(lrng.Cells(RowCtr, 14).Value) Then NodeWeight(ii) = lrng.Cells(RowCtr, 14).Value
-            If NodeWeight(ii) < 0 Then
-                MsgBox("Concentrated weight value must be >= 0")
-                GoTo 100
-            End If
-            KAll(3 * ii - 2, 3 * ii - 2) = KAll(3 * ii - 2, 3 * ii - 2) + SpringX(ii)
-            KAll(3 * ii - 1, 3 * ii - 1) = KAll(3 * ii - 1, 3 * ii - 1) + SpringY(ii)
-            KAll(3 * ii, 3 * ii) = KAll(3 * ii, 3 * ii) + SpringR(ii)
+            If Not ReadNodeSprings(lrng, ii, SpringX, SpringY, SpringR, NodeWeight, KAll) Then GoTo 100
         Next
 
-        ' A non-numeric gravity cell is cleared so that it reads as 0 and fails the check.
-        If IsNumeric(lrng.Cells(3, 9).Value) = False Then
-            lrng.Cells(3, 9).ClearContents()
-        End If
-        Grav = lrng.Cells(3, 9).Value
-        If Grav <= 0 Then
-            TF3 = "Positive gravitational constant required."
-            Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
+        If Not ReadGravity(lrng, Grav) Then GoTo 100
 
         ' Reordered layout as in the time-history solve: all x, y translations first (node i at
         ' 2i-1 and 2i), then all rotations (node i at 2N+i). OrdIdx maps node-major to reordered.
@@ -686,71 +421,31 @@ Partial Public Class AddinModule
         ' -0.123456789 marks a free degree of freedom. The free ones are kept in reordered order;
         ' the massed ones (the free translations) come first and are the MassDof master entries,
         ' the rest are condensed out.
-        NumFree = 0
+        FreeDof = FreeDofs(DofVal, 3 * NumAllNodes)
+        NumFree = UBound(FreeDof)
         MassDof = 0
-        For ii = 1 To 3 * NumAllNodes
-            If DofVal(ii) = -0.123456789 Then
-                NumFree = NumFree + 1
-                If MassOrd(ii) <> 0 Then
-                    MassDof = MassDof + 1
-                End If
+        For ii = 1 To NumFree
+            If MassOrd(FreeDof(ii)) <> 0 Then
+                MassDof = MassDof + 1
             End If
         Next
-
-        ReDim KRed(NumFree, NumFree)
-        ReDim MassCond(MassDof, MassDof)
-        jj = 0
-        For ii = 1 To 3 * NumAllNodes
-            If DofVal(ii) = -0.123456789 Then
-                jj = jj + 1
-                If jj <= MassDof Then
-                    MassCond(jj, jj) = MassOrd(ii)
-                End If
-                pp = 0
-                For nn = 1 To 3 * NumAllNodes
-                    If DofVal(nn) = -0.123456789 Then
-                        pp = pp + 1
-                        KRed(jj, pp) = KOrd(ii, nn)
-                    End If
-                Next nn
-            End If
-        Next ii
-
         SlaveDim = NumFree - MassDof
-        ReDim Kss(SlaveDim, SlaveDim)
-        For ii = 1 To SlaveDim
-            For nn = 1 To SlaveDim
-                Kss(ii, nn) = KRed(MassDof + ii, MassDof + nn)
-            Next
+        ReDim MassIdx(MassDof)
+        ReDim SlaveIdx(SlaveDim)
+        ReDim MassCond(MassDof, MassDof)
+        For ii = 1 To NumFree
+            If ii <= MassDof Then
+                MassIdx(ii) = FreeDof(ii)
+                MassCond(ii, ii) = MassOrd(FreeDof(ii))
+            Else
+                SlaveIdx(ii - MassDof) = FreeDof(ii)
+            End If
         Next
-        Call InverseMatrix1(SlaveDim, Kss, KssInv)
 
         ' Static condensation: KCondObj = Kmm - Kms·Kss^-1·Ksm.
-        ReDim KmsKssInv(MassDof, SlaveDim)
-        For ii = 1 To MassDof
-            For nn = 1 To SlaveDim
-                For xx = 1 To SlaveDim
-                    KmsKssInv(ii, nn) = KmsKssInv(ii, nn) + KRed(ii, MassDof + xx) * KssInv(xx, nn)
-                Next
-            Next
-        Next
-        ReDim KCondObj(MassDof, MassDof)
-        For ii = 1 To MassDof
-            For nn = 1 To MassDof
-                KCondObj(ii, nn) = KRed(ii, nn)
-                For xx = 1 To SlaveDim
-                    KCondObj(ii, nn) = KCondObj(ii, nn) - KmsKssInv(ii, xx) * KRed(MassDof + xx, nn)
-                Next
-            Next
-        Next
+        Call CondenseStiffness(KOrd, MassIdx, MassDof, SlaveIdx, SlaveDim, KmsKssInv, KCondObj)
 
-        For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 10) Then GoTo 100
 
         '*****************************************
         '   natural frequencies and mode shapes
@@ -872,13 +567,7 @@ Partial Public Class AddinModule
 
         ExcelApp.ScreenUpdating = False
 
-        For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 10) Then GoTo 100
 
         '*****************************************
         '   modal response, one loaded node at a time
@@ -1002,23 +691,11 @@ Partial Public Class AddinModule
         lrng.Cells(74, 7).Value = AllY(MinNode)
         lrng.Cells(74, 8).Value = MinDispTime
 
-        For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 10) Then GoTo 100
 
         ' Clears the old output block from E78 before new rows are written.
-        PinNodeNameX = 0
-        Do While Not IsNothing(lrng.Cells(78, 5 + PinNodeNameX).Value)
-            PinNodeNameX = PinNodeNameX + 1
-        Loop
-        PinNodeNameXX = 0
-        Do While Not IsNothing(lrng.Cells(78 + PinNodeNameXX, 6).Value)
-            PinNodeNameXX = PinNodeNameXX + 1
-        Loop
+        PinNodeNameX = CountFilled(lrng, 78, 5, True)
+        PinNodeNameXX = CountFilled(lrng, 78, 6, False)
         With Ws
             .Range(.Cells(78, 5), .Cells(78 + PinNodeNameXX + 1, 5 + PinNodeNameX + 1)).Clear()
         End With
@@ -1029,40 +706,16 @@ Partial Public Class AddinModule
         For nn = 1 To 2 * NumAllNodes
             DofVal(nn) = DispHist(nn, 0)
         Next
-        NumFree = 0
-        For nn = 1 To 3 * NumAllNodes
-            If DofVal(nn) = -0.123456789 Then
-                NumFree = NumFree + 1
-            End If
-        Next
         ReDim RestrCopy(3 * NumAllNodes)
         For ii = 1 To 3 * NumAllNodes
             RestrCopy(ii) = DofVal(ii)
         Next
-        ReDim KRed(NumFree, NumFree)
-        jj = 0
-        For ii = 1 To 3 * NumAllNodes
-            If DofVal(ii) = -0.123456789 Then
-                jj = jj + 1
-                pp = 0
-                For nn = 1 To 3 * NumAllNodes
-                    If DofVal(nn) = -0.123456789 Then
-                        pp = pp + 1
-                        KRed(jj, pp) = KOrd(ii, nn)
-                    End If
-                Next
-            End If
-        Next
-        ReDim KInv(NumFree, NumFree)
+        FreeDof = FreeDofs(DofVal, 3 * NumAllNodes)
+        NumFree = UBound(FreeDof)
+        KRed = SubMatrix(KOrd, FreeDof, NumFree)
         Call InverseMatrix(NumFree, KRed, KInv)
 
-        For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 10) Then GoTo 100
 
         '*****************************************
         '   segment results for each output time
@@ -1075,13 +728,7 @@ Partial Public Class AddinModule
             ' Four progress checkpoints, one per fifth of the steps, in order and at most once.
             If ii > (ProgStage + 1) * NumSteps / 5 And ProgStage < 4 Then
                 ProgStage = ProgStage + 1
-                For pgi = 1 To 10
-                    UF32.ProgressBar1.PerformStep()
-                Next
-                System.Windows.Forms.Application.DoEvents()
-                If UF32.CheckBox1.Checked = True Then
-                    GoTo 100
-                End If
+                If ProgressCancelled(UF32, 10) Then GoTo 100
             End If
 
             ' The time goes in column E on the first row of each block of 11·NumElem rows.
@@ -1109,35 +756,9 @@ Partial Public Class AddinModule
                         NodeC = NodeA
                         PosL = 0
 
-                        ' Global to local: Ax along the segment, Tr across it.
-                        AxI = SegCos(SegCtr) * DofVal(2 * NodeA - 1) + SegSin(SegCtr) * DofVal(2 * NodeA)
-                        AxJ = SegCos(SegCtr) * DofVal(2 * NodeB - 1) + SegSin(SegCtr) * DofVal(2 * NodeB)
-                        TrI = -SegSin(SegCtr) * DofVal(2 * NodeA - 1) + SegCos(SegCtr) * DofVal(2 * NodeA)
-                        TrJ = -SegSin(SegCtr) * DofVal(2 * NodeB - 1) + SegCos(SegCtr) * DofVal(2 * NodeB)
-                        RotI = DofVal(2 * NumAllNodes + NodeA)
-                        RotJ = DofVal(2 * NumAllNodes + NodeB)
-
-                        ' Curvature CurvA + CurvB·x of the segment's cubic, by segment type:
-                        ' 1 continuous, 2 released at j, 3 released at i, 4 released at both.
-                        If SegType(SegCtr) = 1 Then
-                            CurvB = 12 / SegL ^ 3 * (TrI - TrJ + 0.5 * RotI * SegL + 0.5 * RotJ * SegL)
-                            CurvA = (RotJ - RotI) / SegL - 0.5 * CurvB * SegL
-                        End If
-                        If SegType(SegCtr) = 2 Then
-                            CurvB = 3 * (TrI - TrJ + RotI * SegL) / SegL ^ 3
-                            CurvA = -CurvB * SegL
-                        End If
-                        If SegType(SegCtr) = 3 Then
-                            CurvB = 3 * (TrI - TrJ + RotJ * SegL) / SegL ^ 3
-                            CurvA = 0
-                        End If
-                        If SegType(SegCtr) = 4 Then
-                            CurvB = 0
-                            CurvA = 0
-                        End If
-
-                        ' Elongation gives a negative axial value.
-                        AxialF = -1 * (AxJ - AxI) * SegEA(SegCtr) / SegL
+                        Call SegmentForces(SegType(SegCtr), SegL, SegCos(SegCtr), SegSin(SegCtr), SegEA(SegCtr), _
+                                           DofVal(2 * NodeA - 1), DofVal(2 * NodeA), DofVal(2 * NumAllNodes + NodeA), _
+                                           DofVal(2 * NodeB - 1), DofVal(2 * NodeB), DofVal(2 * NumAllNodes + NodeB), CurvA, CurvB, AxialF)
                     Else
                         NodeC = SegNodeJ(SegCtr)
                         PosL = SegL
@@ -1152,24 +773,7 @@ Partial Public Class AddinModule
                     DelX = DofVal(2 * NodeC - 1)
                     DelY = DofVal(2 * NodeC)
 
-                    lrng.Cells(77 + RowCtr, 6).Value = jj
-                    lrng.Cells(77 + RowCtr, 7).Value = PosX
-                    lrng.Cells(77 + RowCtr, 8).Value = PosY
-                    lrng.Cells(77 + RowCtr, 9).Value = DelX
-                    lrng.Cells(77 + RowCtr, 10).Value = DelY
-                    lrng.Cells(77 + RowCtr, 11).Value = MomentOut
-                    lrng.Cells(77 + RowCtr, 12).Value = ShearOut
-                    lrng.Cells(77 + RowCtr, 13).Value = AxialF
-                    lrng.Cells(77 + RowCtr, 14).Value = StressPlus
-                    lrng.Cells(77 + RowCtr, 15).Value = StressMinus
-
-                    lrng.Cells(77 + RowCtr, 9).Interior.ColorIndex = 43
-                    lrng.Cells(77 + RowCtr, 10).Interior.ColorIndex = 43
-                    lrng.Cells(77 + RowCtr, 11).Interior.ColorIndex = 4
-                    lrng.Cells(77 + RowCtr, 12).Interior.ColorIndex = 44
-                    lrng.Cells(77 + RowCtr, 13).Interior.ColorIndex = 26
-                    lrng.Cells(77 + RowCtr, 14).Interior.ColorIndex = 8
-                    lrng.Cells(77 + RowCtr, 15).Interior.ColorIndex = 42
+                    Call WriteSegmentRow(lrng, 77 + RowCtr, 6, {jj, PosX, PosY, DelX, DelY, MomentOut, ShearOut, AxialF, StressPlus, StressMinus})
 
                     ' As in the time-history solve: seeded from StressPlus at step 0, extremes
                     ' with time and position from step 1 on.
@@ -1178,30 +782,21 @@ Partial Public Class AddinModule
                         MinStress = StressPlus
                     End If
                     If ii > 0 Then
-                        If MaxStress < StressPlus Then
-                            MaxStress = StressPlus
-                            MaxStressTime = ii * DelT
-                            MaxStressX = PosX
-                            MaxStressY = PosY
-                        End If
-                        If MaxStress < StressMinus Then
-                            MaxStress = StressMinus
-                            MaxStressTime = ii * DelT
-                            MaxStressX = PosX
-                            MaxStressY = PosY
-                        End If
-                        If MinStress > StressPlus Then
-                            MinStress = StressPlus
-                            MinStressTime = ii * DelT
-                            MinStressX = PosX
-                            MinStressY = PosY
-                        End If
-                        If MinStress > StressMinus Then
-                            MinStress = StressMinus
-                            MinStressTime = ii * DelT
-                            MinStressX = PosX
-                            MinStressY = PosY
-                        End If
+                        ' The (+) side first, then the (-) side, for each extreme.
+                        For Each StressVal As Double In {StressPlus, StressMinus}
+                            If MaxStress < StressVal Then
+                                MaxStress = StressVal
+                                MaxStressTime = ii * DelT
+                                MaxStressX = PosX
+                                MaxStressY = PosY
+                            End If
+                            If MinStress > StressVal Then
+                                MinStress = StressVal
+                                MinStressTime = ii * DelT
+                                MinStressX = PosX
+                                MinStressY = PosY
+                            End If
+                        Next
                     End If
                 Next kk
             Next jj

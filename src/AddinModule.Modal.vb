@@ -15,14 +15,12 @@ Partial Public Class AddinModule
         Dim Bbb As String
         Dim Style As MsgBoxStyle
         Dim Within As MsgBoxResult
-        Dim BadTemplate As Boolean
 
         Dim ii As Integer
         Dim jj As Integer
         Dim kk As Integer
         Dim nn As Integer
         Dim mq As Integer
-        Dim xx As Integer
         Dim sg As Integer
         Dim RowCtr As Integer
         Dim NumElem As Integer
@@ -82,17 +80,13 @@ Partial Public Class AddinModule
         Dim SegNodeJ() As Integer
         Dim MassIdx() As Integer
         Dim SlaveIdx() As Integer
-        Dim DofIdx(6) As Integer
 
-        Dim ElemK(,) As Double
         Dim KAll(,) As Double
         Dim KmsKssInv(,) As Double
         Dim MassCond(,) As Double
         Dim ModeAll(,) As Double
 
         Dim Freq() As Object
-        Dim Kss(,) As Object
-        Dim KssInv(,) As Object
         Dim KCondObj(,) As Object
         Dim ModeShapes(,) As Object
 
@@ -106,56 +100,13 @@ Partial Public Class AddinModule
         Dim Ws As Excel.Worksheet = CType(ExcelApp.ActiveSheet, Excel.Worksheet)
         Dim lrng As Excel.Range = Ws.Range("A1")
 
-        If lrng.Cells(3, 2).Value <> "Modal 2D Frame Module" Then
-            TF3 = "Modal 2D Frame Module template needs to be loaded."
-            Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
-
-        For ii = 0 To 8
-            If IsNumeric(lrng.Cells(6, 2 + ii).Value) = False Then BadTemplate = True
-        Next
-        For ii = 0 To 2
-            If IsNumeric(lrng.Cells(37, 2 + ii).Value) = False Then BadTemplate = True
-        Next
-        If BadTemplate Or lrng.Cells(5, 3).Value <> "node i" Or lrng.Cells(3, 16).Value <> "About" Or lrng.Cells(5, 7).Value <> "E" _
-                Or lrng.Cells(5, 8).Value <> "I" Or lrng.Cells(36, 2).Value <> "Node #" Or lrng.Cells(36, 3).Value <> "x" Or lrng.Cells(36, 4).Value <> "y" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
-            Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
+        If Not SolveTemplateReady(lrng, "Modal 2D Frame Module", 9) Then GoTo 100
 
         ' Non-numeric entries in the element block (B6:P35) and the node block (B37:N66) are
         ' cleared so that later reads see only numbers or blanks.
-        For ii = 0 To 29
-            For nn = 0 To 14
-                If IsNumeric(lrng.Cells(6 + ii, 2 + nn).Value) = False Then
-                    lrng.Cells(6 + ii, 2 + nn).ClearContents()
-                End If
-            Next
-            For nn = 0 To 12
-                If IsNumeric(lrng.Cells(37 + ii, 2 + nn).Value) = False Then
-                    lrng.Cells(37 + ii, 2 + nn).ClearContents()
-                End If
-            Next
-        Next
+        Call ClearNonNumericInput(lrng, 13)
 
-        ' A non-numeric gravity cell is cleared so that it reads as 0 and fails the check.
-        If IsNumeric(lrng.Cells(3, 9).Value) = False Then
-            lrng.Cells(3, 9).ClearContents()
-        End If
-        Grav = lrng.Cells(3, 9).Value
-        If Grav <= 0 Then
-            TF3 = "Positive gravitational constant required."
-            Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            GoTo 100
-        End If
+        If Not ReadGravity(lrng, Grav) Then GoTo 100
 
         ' A chart that is not present raises an error on Delete, which Resume Next skips.
         On Error Resume Next
@@ -171,56 +122,21 @@ Partial Public Class AddinModule
             Next nn
         Next ii
 
-        '*************************************************
-        ' Row 68 as the time history solve writes it: "Mode n" in E, G, I, K and M, each
-        ' frequency in the column to its right. Row 69 heads the columns of the rows below.
-        lrng.Cells(68, 4).Value = "Freq., Hz"
-        With lrng.Cells(68, 4).AddComment
-            .Visible = False
-            .Shape.TextFrame.Characters.Font.Bold = False
-            .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = 100
-            .Shape.Width = 100
-            .Text("Modal Frequency, Hz.")
-        End With
-        lrng.Cells(69, 2).Value = "Segment #"
-        lrng.Cells(69, 3).Value = "x"
-        lrng.Cells(69, 4).Value = "y"
+        ' Row 68: the frequency headings; row 69 heads the columns of the rows below.
+        Call WriteFrequencyHeadings(lrng)
+        Call WriteHeading(lrng.Cells(69, 2), "Segment #")
+        Call WriteHeading(lrng.Cells(69, 3), "x")
+        Call WriteHeading(lrng.Cells(69, 4), "y")
         For mq = 1 To 5
-            lrng.Cells(68, 3 + 2 * mq).Value = "Mode " & mq
-            lrng.Cells(69, 3 + 2 * mq).Value = "del x"
-            lrng.Cells(69, 4 + 2 * mq).Value = "del y"
-            With lrng.Cells(68, 3 + 2 * mq).AddComment
-                .Visible = False
-                .Shape.TextFrame.Characters.Font.Bold = False
-                .Shape.TextFrame.Characters.Font.Size = 8
-                .Shape.Height = 100
-                .Shape.Width = 100
-                .Text(Choose(mq, "1st", "2nd", "3rd", "4th", "5th") & " Mode, Hz.")
-            End With
-        Next
-        For nn = 2 To 14
-            If nn = 4 Or (nn > 4 And nn Mod 2 = 1) Then
-                lrng.Cells(68, nn).Font.Bold = True
-                lrng.Cells(68, nn).HorizontalAlignment = -4108
-                lrng.Cells(68, nn).ShrinkToFit = True
-            End If
-            lrng.Cells(69, nn).Font.Bold = True
-            lrng.Cells(69, nn).HorizontalAlignment = -4108
-            lrng.Cells(69, nn).ShrinkToFit = True
+            Call WriteHeading(lrng.Cells(69, 3 + 2 * mq), "del x")
+            Call WriteHeading(lrng.Cells(69, 4 + 2 * mq), "del y")
         Next
 
         '*****************************************
         '   elements, split into ten segments each
         '*****************************************
-        NumElem = 0
-        Do While Not IsNothing(lrng.Cells(6 + NumElem, 3).Value) And NumElem < 30
-            NumElem = NumElem + 1
-        Loop
-        NumNodes = 0
-        Do While Not IsNothing(lrng.Cells(37 + NumNodes, 3).Value) And NumNodes < 30
-            NumNodes = NumNodes + 1
-        Loop
+        NumElem = CountInputRows(lrng, 6)
+        NumNodes = CountInputRows(lrng, 37)
         ' Each element adds 9 interior nodes, numbered after the sheet nodes.
         NumAllNodes = NumNodes + 9 * NumElem
 
@@ -248,7 +164,6 @@ Partial Public Class AddinModule
         ReDim NodeTypeJ(NumElem)
         ReDim SegNodeI(10 * NumElem)
         ReDim SegNodeJ(10 * NumElem)
-        ReDim ElemK(6, 6)
         ReDim KAll(3 * NumAllNodes, 3 * NumAllNodes)
 
         For ii = 1 To NumNodes
@@ -262,84 +177,13 @@ Partial Public Class AddinModule
         SegCtr = 0
         For ii = 1 To NumElem
             RowCtr = 5 + ii
-            ElNodeI(ii) = lrng.Cells(RowCtr, 3).Value
-            If ElNodeI(ii) <= 0 Then
-                MsgBox("node number i must be > 0")
-                GoTo 100
-            End If
-            If ElNodeI(ii) > NumNodes Then
-                MsgBox("node number not defined")
-                GoTo 100
-            End If
-            ElNodeJ(ii) = lrng.Cells(RowCtr, 5).Value
-            If ElNodeJ(ii) <= 0 Then
-                MsgBox("node number j must be > 0")
-                GoTo 100
-            End If
-            If ElNodeJ(ii) > NumNodes Then
-                MsgBox("node number not defined")
-                GoTo 100
-            End If
-            If ElNodeI(ii) = ElNodeJ(ii) Then
-                MsgBox("node number i must be different then node number j for an element")
-                GoTo 100
-            End If
+            If Not ReadElementEnds(lrng, ii, NumNodes, NodeX, NodeY, ElNodeI, ElNodeJ, ElLen, ElCos, ElSin) Then GoTo 100
             ElDx = NodeX(ElNodeJ(ii)) - NodeX(ElNodeI(ii))
             ElDy = NodeY(ElNodeJ(ii)) - NodeY(ElNodeI(ii))
-            ElLen(ii) = (ElDx ^ 2 + ElDy ^ 2) ^ 0.5
-            If ElLen(ii) <= 0 Then
-                MsgBox("element length must be > 0")
-                GoTo 100
-            End If
-            ElCos(ii) = ElDx / ElLen(ii)
-            ElSin(ii) = ElDy / ElLen(ii)
-
-            ' A blank or 0 joint type means type 2 (moment carrying); 1 is a pin.
-            NodeTypeI(ii) = lrng.Cells(RowCtr, 4).Value
-            If NodeTypeI(ii) = 0 Then NodeTypeI(ii) = 2
-            If NodeTypeI(ii) <> 1 And NodeTypeI(ii) <> 2 Then
-                MsgBox("element i node type must be 1 or 2")
-                GoTo 100
-            End If
-            NodeTypeJ(ii) = lrng.Cells(RowCtr, 6).Value
-            If NodeTypeJ(ii) = 0 Then NodeTypeJ(ii) = 2
-            If NodeTypeJ(ii) <> 1 And NodeTypeJ(ii) <> 2 Then
-                MsgBox("element j node type must be 1 or 2")
-                GoTo 100
-            End If
 
             ' Modulus, inertia and area: blank on the first row is an error, blank on a later row
             ' repeats the previous row. A blank density is 0.
-            Modulus(ii) = lrng.Cells(RowCtr, 7).Value
-            If Modulus(ii) = 0 And ii = 1 Then
-                MsgBox("Modulus input required")
-                GoTo 100
-            End If
-            If Modulus(ii) = 0 Then Modulus(ii) = Modulus(ii - 1)
-            If Modulus(ii) <= 0 Then
-                MsgBox("Modulus must be > 0")
-                GoTo 100
-            End If
-            Inertia(ii) = lrng.Cells(RowCtr, 8).Value
-            If Inertia(ii) = 0 And ii = 1 Then
-                MsgBox("Moment of inertia input required")
-                GoTo 100
-            End If
-            If Inertia(ii) = 0 Then Inertia(ii) = Inertia(ii - 1)
-            If Inertia(ii) <= 0 Then
-                MsgBox("Inertia must be > 0")
-                GoTo 100
-            End If
-            Area(ii) = lrng.Cells(RowCtr, 9).Value
-            If Area(ii) = 0 And ii = 1 Then
-                MsgBox("Area input required")
-                GoTo 100
-            End If
-            If Area(ii) = 0 Then Area(ii) = Area(ii - 1)
-            If Area(ii) <= 0 Then
-                MsgBox("Area must be > 0")
-                GoTo 100
-            End If
+            If Not ReadElementSection(lrng, ii, NodeTypeI, NodeTypeJ, Modulus, Inertia, Area) Then GoTo 100
             Density(ii) = lrng.Cells(RowCtr, 10).Value
             If Density(ii) < 0 Then
                 MsgBox("Density must be >= 0")
@@ -351,38 +195,15 @@ Partial Public Class AddinModule
             ' last segment carry an end release (types 3 and 2); the others are type 1.
             For jj = 1 To 10
                 SegCtr = SegCtr + 1
-                If jj = 1 Then
-                    SegNodeI(SegCtr) = ElNodeI(ii)
-                Else
-                    SegNodeI(SegCtr) = NodeCtr
-                End If
-                If jj = 10 Then
-                    SegNodeJ(SegCtr) = ElNodeJ(ii)
-                Else
-                    NodeCtr = NodeCtr + 1
-                    SegNodeJ(SegCtr) = NodeCtr
+                Call NumberSegment(jj, ElNodeI(ii), ElNodeJ(ii), NodeTypeI(ii), NodeTypeJ(ii), NodeCtr, SegNodeI(SegCtr), SegNodeJ(SegCtr), SegType)
+                If jj < 10 Then
                     AllX(NodeCtr) = NodeX(ElNodeI(ii)) + jj * ElDx / 10
                     AllY(NodeCtr) = NodeY(ElNodeI(ii)) + jj * ElDy / 10
                     FixX(NodeCtr) = -0.123456789
                     FixY(NodeCtr) = -0.123456789
                     FixR(NodeCtr) = -0.123456789
                 End If
-                SegType = 1
-                If jj = 1 And NodeTypeI(ii) = 1 Then SegType = 3
-                If jj = 10 And NodeTypeJ(ii) = 1 Then SegType = 2
-
-                Call FrameStiffness(Modulus(ii) * Inertia(ii), Modulus(ii) * Area(ii), ElLen(ii) / 10, ElCos(ii), ElSin(ii), SegType, ElemK)
-                ' Scatters the 6x6 segment matrix into the x, y, rotation blocks of both end
-                ' nodes (node-major: node n uses 3n-2, 3n-1, 3n).
-                For kk = 1 To 3
-                    DofIdx(kk) = 3 * SegNodeI(SegCtr) - 3 + kk
-                    DofIdx(kk + 3) = 3 * SegNodeJ(SegCtr) - 3 + kk
-                Next
-                For kk = 1 To 6
-                    For nn = 1 To 6
-                        KAll(DofIdx(kk), DofIdx(nn)) = KAll(DofIdx(kk), DofIdx(nn)) + ElemK(kk, nn)
-                    Next
-                Next
+                Call AddSegmentStiffness(KAll, Modulus(ii) * Inertia(ii), Modulus(ii) * Area(ii), ElLen(ii) / 10, ElCos(ii), ElSin(ii), SegType, SegNodeI(SegCtr), SegNodeJ(SegCtr))
             Next jj
         Next ii
 
@@ -395,37 +216,17 @@ Partial Public Class AddinModule
             If IsNothing(lrng.Cells(RowCtr, 5).Value) Then FixX(ii) = -0.123456789 Else FixX(ii) = 0
             If IsNothing(lrng.Cells(RowCtr, 6).Value) Then FixY(ii) = -0.123456789 Else FixY(ii) = 0
             If IsNothing(lrng.Cells(RowCtr, 7).Value) Then FixR(ii) = -0.123456789 Else FixR(ii) = 0
-            SpringX(ii) = lrng.Cells(RowCtr, 11).Value
-            SpringY(ii) = lrng.Cells(RowCtr, 12).Value
-            SpringR(ii) = lrng.Cells(RowCtr, 13).Value
-            If SpringX(ii) < 0 Or SpringY(ii) < 0 Or SpringR(ii) < 0 Then
-                MsgBox("Spring value must be >= 0")
-                GoTo 100
-            End If
-            NodeWeight(ii) = lrng.Cells(RowCtr, 14).Value
-            If NodeWeight(ii) < 0 Then
-                MsgBox("Concentrated weight value must be >= 0")
-                GoTo 100
-            End If
+            If Not ReadNodeSprings(lrng, ii, SpringX, SpringY, SpringR, NodeWeight, KAll) Then GoTo 100
         Next
 
-        UF32 = New FrameCharts5
-        UF32.Show()
-        System.Windows.Forms.Application.DoEvents()
-        UF32.CheckBox1.Checked = False
-        UF32.ProgressBar1.Minimum = 0
-        UF32.ProgressBar1.Maximum = 100
-        UF32.ProgressBar1.Step = 1
+        UF32 = ShowProgress(1)
         ExcelApp.ScreenUpdating = False
 
-        ' Springs on the diagonal; half of each segment's weight (density x area x length) and
-        ' the node weights, over gravity, as mass on the translations.
+        ' Half of each segment's weight (density x area x length) and the node weights, over
+        ' gravity, as mass on the translations.
         ReDim MassAll(3 * NumAllNodes)
         ReDim RestrAll(3 * NumAllNodes)
         For ii = 1 To NumAllNodes
-            KAll(3 * ii - 2, 3 * ii - 2) = KAll(3 * ii - 2, 3 * ii - 2) + SpringX(ii)
-            KAll(3 * ii - 1, 3 * ii - 1) = KAll(3 * ii - 1, 3 * ii - 1) + SpringY(ii)
-            KAll(3 * ii, 3 * ii) = KAll(3 * ii, 3 * ii) + SpringR(ii)
             MassAll(3 * ii - 2) = NodeWeight(ii) / Grav
             MassAll(3 * ii - 1) = NodeWeight(ii) / Grav
             RestrAll(3 * ii - 2) = FixX(ii)
@@ -441,13 +242,7 @@ Partial Public Class AddinModule
             Next
         Next
 
-        For ii = 1 To 25
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 25) Then GoTo 100
 
         '*****************************************
         '   condensation of the free DOFs without mass
@@ -471,45 +266,14 @@ Partial Public Class AddinModule
             End If
         Next
 
-        ReDim Kss(SlaveDim, SlaveDim)
-        For ii = 1 To SlaveDim
-            For nn = 1 To SlaveDim
-                Kss(ii, nn) = KAll(SlaveIdx(ii), SlaveIdx(nn))
-            Next
-        Next
-        ReDim KssInv(SlaveDim, SlaveDim)
-        Call InverseMatrix1(SlaveDim, Kss, KssInv)
-
-        ReDim KmsKssInv(MassDof, SlaveDim)
-        For ii = 1 To MassDof
-            For nn = 1 To SlaveDim
-                For xx = 1 To SlaveDim
-                    KmsKssInv(ii, nn) = KmsKssInv(ii, nn) + KAll(MassIdx(ii), SlaveIdx(xx)) * KssInv(xx, nn)
-                Next
-            Next
-        Next
-
         ' KCondObj = Kmm - Kms Kss^-1 Ksm; MassCond is the diagonal lumped mass.
-        ReDim KCondObj(MassDof, MassDof)
+        Call CondenseStiffness(KAll, MassIdx, MassDof, SlaveIdx, SlaveDim, KmsKssInv, KCondObj)
         ReDim MassCond(MassDof, MassDof)
         For ii = 1 To MassDof
             MassCond(ii, ii) = MassAll(MassIdx(ii))
-            For nn = 1 To MassDof
-                SumVal = KAll(MassIdx(ii), MassIdx(nn))
-                For xx = 1 To SlaveDim
-                    SumVal = SumVal - KmsKssInv(ii, xx) * KAll(SlaveIdx(xx), MassIdx(nn))
-                Next
-                KCondObj(ii, nn) = SumVal
-            Next
         Next
 
-        For ii = 1 To 25
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 25) Then GoTo 100
 
         '*****************************************
         '   natural frequencies and mode shapes
@@ -545,13 +309,7 @@ Partial Public Class AddinModule
             Next
         Next
 
-        For ii = 1 To 25
-            UF32.ProgressBar1.PerformStep()
-        Next ii
-        System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
-            GoTo 100
-        End If
+        If ProgressCancelled(UF32, 25) Then GoTo 100
 
         '*****************************************
         '   11 rows per element from row 70
@@ -606,10 +364,7 @@ Partial Public Class AddinModule
             PlotW = CInt(400 * (MaxX - MinX) / (MaxY - MinY))
             If PlotW < 150 Then PlotW = 150
         End If
-        ChartLeft = 0
-        For ii = 1 To 17
-            ChartLeft = ChartLeft + lrng(1, ii).Width
-        Next
+        ChartLeft = ChartsLeft(lrng)
 
         ' Chart calls that fail are skipped, as in the other charts.
         On Error Resume Next
@@ -628,32 +383,16 @@ Partial Public Class AddinModule
                     PlotX(kk) = AllX(NodeA) + 0.1 * Span * ModeAll(3 * NodeA - 2, mq)
                     PlotY(kk) = AllY(NodeA) + 0.1 * Span * ModeAll(3 * NodeA - 1, mq)
                 Next
-                ChartVal.SeriesCollection.NewSeries()
-                ChartVal.SeriesCollection(jj).XValues = PlotX
-                ChartVal.SeriesCollection(jj).Values = PlotY
-                ChartVal.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
-                ChartVal.SeriesCollection(jj).Format.Line.Weight = 1.5F
-                ChartVal.SeriesCollection(jj).Border.Color = RGB(255, 0, 0)
+                Call AddChartLine(ChartVal, jj, PlotX, PlotY, RGB(255, 0, 0))
             Next
+            Call FormatFrameChart(ChartVal, "Mode " & mq & ", " & Format(Freq(mq), "0.###") & " Hz")
+            ' Both axes span the frame with a margin of a tenth of its larger extent.
             Xaxis1 = ChartVal.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
-            Xaxis1.HasMajorGridlines = False
-            Xaxis1.HasMinorGridlines = False
-            Xaxis1.MajorTickMark = CType(-1, Excel.XlTickMark)
-            Xaxis1.MinorTickMark = CType(0, Excel.XlTickMark)
-            Xaxis1.Border.LineStyle = True
             Xaxis1.MaximumScale = MaxX + 0.1 * Span
             Xaxis1.MinimumScale = MinX - 0.1 * Span
             Yaxis1 = ChartVal.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
-            Yaxis1.HasMajorGridlines = False
-            Yaxis1.HasMinorGridlines = False
-            Yaxis1.MajorTickMark = CType(-1, Excel.XlTickMark)
-            Yaxis1.MinorTickMark = CType(0, Excel.XlTickMark)
-            Yaxis1.Border.LineStyle = True
             Yaxis1.MaximumScale = MaxY + 0.1 * Span
             Yaxis1.MinimumScale = MinY - 0.1 * Span
-            ChartVal.HasLegend = False
-            ChartVal.Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters.Text = "Mode " & mq & ", " & Format(Freq(mq), "0.###") & " Hz"
-            ChartVal.PlotArea.Top = 30
         Next
         On Error GoTo Errhandler
 
