@@ -1890,7 +1890,7 @@ Partial Public Class AddinModule
         End If
 
         If IsNothing(lrng.Cells(3, 12).Value) Or lrng.Cells(3, 12).Value = 0 Then
-            ' The default length is five periods of the first mode, but at least twice the
+            ' The default length is five periods of the first mode in use, but at least twice the
             ' last force time. Example: 2 Hz gives 2.5 s; a last force time of 0.5 needs only
             ' 1.0, so 2.5 stands.
             TotalTime = 5 * (1 / Freq(1))

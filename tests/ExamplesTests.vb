@@ -21,4 +21,13 @@ Public Class ExamplesTests
         Assert.EndsWith("Solution Complete", host.Messages.Last())
         Assert.NotNull(host(result))
     End Sub
+
+    <Fact>
+    Public Sub ExamplesOnTimeHistorySheetAskBeforeClearing()
+        Dim host As New Host
+        host.Press("Transient Response", Answer.Reply("Yes"))
+        host.Press("2D Frame", Answer.Reply("No"))
+        Assert.StartsWith("2D Frame module already loaded.", host.Messages.Last())
+        Assert.Equal("Time History Excitation 2D Frame Module", host("B3"))
+    End Sub
 End Class
