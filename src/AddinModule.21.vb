@@ -1490,9 +1490,9 @@ Partial Public Class AddinModule
         ReDim LoadAll(3 * NumAllNodes)
         ReDim LoadOrd(3 * NumAllNodes)
 
-        ' Only sheet nodes copy restraints and loads here; the generated nodes are set free
-        ' just below.
-        For ii = 1 To NumNodes
+        ' Every node copies its loads here; the restraints copied for the generated nodes are
+        ' set free just below.
+        For ii = 1 To NumAllNodes
             RestrAll(3 * ii - 2) = FixX(ii)
             RestrAll(3 * ii - 1) = FixY(ii)
             RestrAll(3 * ii) = FixR(ii)
