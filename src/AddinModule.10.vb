@@ -332,9 +332,7 @@ Partial Public Class AddinModule
 
                 If Length(I) <= 0 Then
                     MsgBox("element length must be > 0")
-                    ' Coincident nodes give length 0, and the method returns at once without
-                    ' reaching label 100.
-                    Exit Sub
+                    GoTo 100
                 End If
                 ' The eight cases together give the unit vector from node i to node j, ((xj-xi)/L,
                 ' (yj-yi)/L). Example: i at (0,0) and j at (-3,4) give L = 5 and (-0.6, 0.8). The

@@ -401,11 +401,9 @@ Partial Public Class AddinModule
 			VJST(i) = Math.Abs(Nodeiy0(NodeJ(i)) - Nodeiy0(NodeI(i)))
 			' Example: i at (0, 0) and j at (3, 4) give VIST = 3, VJST = 4 and a length of 5.
 			ElementLength(i) = (VIST(i) ^ 2 + VJST(i) ^ 2) ^ 0.5
-			' Two different node numbers with the same coordinates still give zero length and end
-			' the command here.
 			If ElementLength(i) <= 0.0# Then
 				MsgBox("element length must be > 0")
-				Exit Sub
+				GoTo Err1
 			End If
 
 			'direction cosines for each quadrant

@@ -28,7 +28,7 @@ Partial Public Class AddinModule
         rgeTitle = wrksht.Range("A1")   'get the reference cell of the title area
         ' The branches compare B3 against fixed titles in order and the first match wins. A new
         ' title added here must differ from the others.
-        If rgeTitle.Cells(3, 2).Value = "Static 2D Frame Module" Then    'the Static 2D Frame spreadsheet is active
+        If CStr(rgeTitle.Cells(3, 2).Value) = "Static 2D Frame Module" Then    'the Static 2D Frame spreadsheet is active
             strMessage = "Do you want to Solve the Static 2D Frame"     'set the prompt.
             style = MsgBoxStyle.YesNo : title = "2D Frame"    'define how the prompt is displayed.
             response = MsgBox(strMessage, style, title)    'display prompt.
@@ -39,7 +39,7 @@ Partial Public Class AddinModule
                 Call SolveStatic2DFrame()     'populate the spreadsheet
             Else    'user chose MsgBoxResult.No or pressed ESC key
             End If
-        ElseIf rgeTitle.Cells(3, 2).Value = "Modal 2D Frame Module" Then    'the Modal 2D Frame spreadsheet is active
+        ElseIf CStr(rgeTitle.Cells(3, 2).Value) = "Modal 2D Frame Module" Then    'the Modal 2D Frame spreadsheet is active
             strMessage = "Do you want to Solve the Modal 2D Frame?"     'set the prompt.
             style = MsgBoxStyle.YesNo : title = "2D Frame"    'define how the prompt is displayed.
             response = MsgBox(strMessage, style, title)    'display prompt.
@@ -50,7 +50,7 @@ Partial Public Class AddinModule
                 Call SolveModal2DFrame()     'populate the spreadsheet
             Else    'user chose MsgBoxResult.No or pressed ESC key
             End If
-        ElseIf rgeTitle.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Then    'the Harmonic Excitation 2D Frame spreadsheet is active
+        ElseIf CStr(rgeTitle.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then    'the Harmonic Excitation 2D Frame spreadsheet is active
             strMessage = "Do you want to Solve the Harmonic Excitation 2D Frame?"     'set the prompt.
             style = MsgBoxStyle.YesNo : title = "2D Frame"    'define how the prompt is displayed.
             response = MsgBox(strMessage, style, title)    'display prompt.
@@ -61,7 +61,7 @@ Partial Public Class AddinModule
                 Call SolveHarmonicExcitation2DFrame()     'populate the spreadsheet
             Else    'user chose MsgBoxResult.No or pressed ESC key
             End If
-        ElseIf rgeTitle.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then    'the Time History Excitation 2D Frame spreadsheet is active
+        ElseIf CStr(rgeTitle.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then    'the Time History Excitation 2D Frame spreadsheet is active
             strMessage = "Do you want to Solve the Time History Excitation 2D Frame?"     'set the prompt.
             style = MsgBoxStyle.YesNo : title = "2D Frame"    'define how the prompt is displayed.
             response = MsgBox(strMessage, style, title)    'display prompt.

@@ -77,8 +77,6 @@ Partial Public Class AddinModule
             Next p
             If Iterations = 10000 Then MsgBox("10000 iterations for 1st mode") : MsgBox(Residual) : Exit Sub
             Iterations = Iterations + 1
-            ' At most 16 passes are made; the tolerance can only end the loop earlier.
-            If Iterations > 15 Then Exit While
         End While
         DominantEigenvalue = g
         'number of modes selected, main program to eigen, resptimes! 
@@ -226,7 +224,6 @@ Partial Public Class AddinModule
 
             If Iterations = 1000 Then MsgBox("1000 iterations for mode 2") : MsgBox(Residual) : Exit Sub
             Iterations = Iterations + 1
-            If Iterations > 15 Then Exit While
         End While
 
         DominantEigenvalue = g
@@ -379,7 +376,6 @@ Partial Public Class AddinModule
 
                 If Iterations = 10000 Then MsgBox("10000 iterations for mode") : MsgBox(k1) : MsgBox(Residual) : Exit Sub
                 Iterations = Iterations + 1
-                If Iterations > 15 Then Exit While
             End While
 
             DominantEigenvalue = g

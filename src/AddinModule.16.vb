@@ -118,7 +118,7 @@ Partial Public Class AddinModule
         ' This searches only the first block of 11 * q rows, where columns G and H hold the X and
         ' Y coordinates offered in the dialog. The first row whose pair equals the selected
         ' ComboBox2 and ComboBox3 items sets FirstHarmonic. If no row matches, FirstHarmonic stays
-        ' 0.
+        ' 0 and no chart is drawn.
         For kk = 1 To 11 * q
             If FrameCharts2Form.ComboBox2.SelectedItem = Rng1.Cells(77 + kk, 7).Value Then
                 If FrameCharts2Form.ComboBox3.SelectedItem = Rng1.Cells(77 + kk, 8).Value Then
@@ -129,6 +129,7 @@ Partial Public Class AddinModule
             End If
 
         Next
+        If FirstHarmonic = 0 Then GoTo 100
 
 
         ' All charts share a size of 400 by 200 points. ChannelWidth also sets how far the view is
@@ -179,12 +180,13 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
                 ' This stops j at the array's upper bound when ss still has steps left. For
                 ' example, qq = 1000 and gg = 3 allow j up to 331, matching the bound CInt(333.33)
                 ' - 2 = 331.
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -195,6 +197,7 @@ Partial Public Class AddinModule
                 ' at time j * gg * y, so consecutive blocks sit gg steps apart on the time axis.
                 DeterPointB(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 9).Value
             Next
+            On Error Resume Next
 
             objChdeter.SeriesCollection.NewSeries()
             objChdeter.SeriesCollection(1).XValues = DeterPointA
@@ -275,9 +278,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -285,6 +289,7 @@ Partial Public Class AddinModule
                 ' This reads column J, the vertical deflection.
                 DeterPointBx(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 10).Value
             Next
+            On Error Resume Next
 
             objChdex.SeriesCollection.NewSeries()
             objChdex.SeriesCollection(1).XValues = DeterPointAx
@@ -358,9 +363,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -369,6 +375,7 @@ Partial Public Class AddinModule
                 ' deflections. For example, 3 and 4 give 5.
                 DeterPointBy(j) = (Rng1.Cells(FirstHarmonic + j * 11 * q, 9).Value ^ 2 + Rng1.Cells(FirstHarmonic + j * 11 * q, 10).Value ^ 2) ^ 0.5
             Next
+            On Error Resume Next
 
             objChdey.SeriesCollection.NewSeries()
             objChdey.SeriesCollection(1).XValues = DeterPointAy
@@ -442,9 +449,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -452,6 +460,7 @@ Partial Public Class AddinModule
                 ' This reads column K.
                 DeterPointBa(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 11).Value
             Next
+            On Error Resume Next
 
             objChdea.SeriesCollection.NewSeries()
             objChdea.SeriesCollection(1).XValues = DeterPointAa
@@ -526,9 +535,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -536,6 +546,7 @@ Partial Public Class AddinModule
                 ' This reads column L.
                 DeterPointBs(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 12).Value
             Next
+            On Error Resume Next
 
             objChdea1.SeriesCollection.NewSeries()
             objChdea1.SeriesCollection(1).XValues = DeterPointAs
@@ -610,9 +621,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -620,6 +632,7 @@ Partial Public Class AddinModule
                 ' This reads column M.
                 DeterPointBax2(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 13).Value
             Next
+            On Error Resume Next
 
             objCheraxix2.SeriesCollection.NewSeries()
             objCheraxix2.SeriesCollection(1).XValues = DeterPointAax2
@@ -692,9 +705,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -702,6 +716,7 @@ Partial Public Class AddinModule
                 ' This reads column N.
                 DeterPointBsx(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 14).Value
             Next
+            On Error Resume Next
 
             objChdea1x.SeriesCollection.NewSeries()
             objChdea1x.SeriesCollection(1).XValues = DeterPointAsx
@@ -774,9 +789,10 @@ Partial Public Class AddinModule
 
             j = -1
 
+            On Error GoTo VariableError
             For ss = 0 To qq Step gg
                 j = j + 1
-                If j > (1 / gg * qq - 2) Then
+                If j > CInt(1 / gg * qq) - 2 Then
                     Exit For
                 End If
 
@@ -784,6 +800,7 @@ Partial Public Class AddinModule
                 ' This reads column O.
                 DeterPointBsy(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 15).Value
             Next
+            On Error Resume Next
 
             objChdea1y.SeriesCollection.NewSeries()
             objChdea1y.SeriesCollection(1).XValues = DeterPointAsy
@@ -836,6 +853,7 @@ Partial Public Class AddinModule
         ' Every path except VariableError arrives here, including the early exits from the
         ' template check and the unchecked CheckBox9.
         ExcelApp.ScreenUpdating = True
+        FrameCharts2Form.Dispose()
 
         SumWidth2 = 0
         For ll = 1 To 14
@@ -980,10 +998,12 @@ Partial Public Class AddinModule
         Exit Sub
 
 
-' Only errors raised before the first chart section land here. These include an unreadable cell
-' value and the CInt overflow from a zero or blank time step. This path exits without passing
-' label 100.
+' Errors raised outside the chart formatting land here. These include an unreadable cell value
+' and the CInt overflow from a zero or blank time step. This path exits without passing label
+' 100, so it turns screen updating back on itself.
 VariableError:
+        ExcelApp.ScreenUpdating = True
+        FrameCharts2Form.Dispose()
         Msg = "Input Error"
         Style = vbCritical
         Title = "2D Frame"

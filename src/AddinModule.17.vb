@@ -95,7 +95,7 @@ Partial Public Class AddinModule
         End If
 
         ' The first row whose X and Y both equal the chosen values wins when coordinates repeat.
-        ' If none match, StartIndex keeps its default of 0.
+        ' If none match, StartIndex keeps its default of 0 and no chart is drawn.
         For Column = 1 To 11 * IsBeam
             If MyDialogBox.ComboBox2.SelectedItem = FrameVar.Cells(77 + Column, 7).Value Then
                 If MyDialogBox.ComboBox3.SelectedItem = FrameVar.Cells(77 + Column, 8).Value Then
@@ -104,6 +104,7 @@ Partial Public Class AddinModule
                 End If
             End If
         Next Column
+        If StartIndex = 0 Then GoTo 100
 
         ChartWidth = 400
         ChartHeight = 200
@@ -136,8 +137,9 @@ Partial Public Class AddinModule
             ' second at RightPoint + 100, top 150.
             LeftPos = LeftPos + 50
             StartRightPos = StartRightPos + 50
-            ' From here on, errors are skipped instead of jumping to ErrHand. The Delete fails
-            ' when no chart of that name exists yet, as on the first run on a sheet.
+            ' From here on, errors are skipped instead of jumping to ErrHand, but for the reading
+            ' of the points. The Delete fails when no chart of that name exists yet, as on the
+            ' first run on a sheet.
             On Error Resume Next
             ' Removing the chart with the name set below makes a rerun replace the chart instead
             ' of adding a second copy on top.
@@ -173,6 +175,7 @@ Partial Public Class AddinModule
             ' Rows advance one block per ArrayCount while the time axis advances StepValue steps
             ' per IndexCount, so block k is plotted at k * StepValue * TimeValueStep. With
             ' StepValue 5 and a 0.01 step, block 3 appears at 0.15.
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 ' The limit is StopIndex / StepValue - 1 as a Double. For StopIndex 200 and
@@ -217,6 +220,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis1 = Chart1.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -281,6 +285,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -313,6 +318,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis3 = Chart2.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -371,6 +377,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -402,6 +409,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis5 = Chart3.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -459,6 +467,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -491,6 +500,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis7 = Chart4.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -549,6 +559,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -581,6 +592,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis9 = Chart5.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -638,6 +650,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -670,6 +683,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis11 = Chart6.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -729,6 +743,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -761,6 +776,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis13 = Chart7.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -819,6 +835,7 @@ Partial Public Class AddinModule
             ArrayCount = -1
             Iteration = 0
 
+            On Error GoTo ErrHand
             For IndexCount = 0 To StopIndex Step StepValue
                 ArrayCount = ArrayCount + 1
                 If ArrayCount > ((1 / StepValue) * StopIndex) - 1 Then
@@ -851,6 +868,7 @@ Partial Public Class AddinModule
                     PointCount = 0
                 End If
             Next IndexCount
+            On Error Resume Next
 
 
             Axis15 = Chart8.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary)
@@ -883,6 +901,7 @@ Partial Public Class AddinModule
 
 100:
         ExcelApp.ScreenUpdating = True
+        MyDialogBox.Dispose()
         ' SimulationTime holds a width in points here, not a time. It starts as the right edge of
         ' column N.
         SimulationTime = 0
@@ -1000,9 +1019,11 @@ Partial Public Class AddinModule
         ' Keeps the normal path from falling into the error handler.
         Exit Sub
 
-' Only errors raised while On Error GoTo is still in force reach here, meaning before the first
-' ticked chart starts. An example is non-numeric text in K3 or L3.
+' Only errors raised while On Error GoTo is in force reach here: before the first ticked chart
+' starts, or while a chart's points are read. An example is non-numeric text in K3 or L3.
 ErrHand:
+        ExcelApp.ScreenUpdating = True
+        MyDialogBox.Dispose()
 
         CommandLine = "Input Error"
         Style = vbCritical

@@ -98,7 +98,7 @@ Partial Public Class AddinModule
         ' Modal results need a mode number from the dialog. CheckBox6 acts as the go-ahead,
         ' and leaving it unchecked exits without drawing. Later boxes override earlier ones,
         ' so with several checked the highest mode wins; with none checked, mode stays 0.
-        If r.Cells.Item(3, 2).Value = "Modal 2D Frame Module" Then
+        If CStr(r.Cells.Item(3, 2).Value) = "Modal 2D Frame Module" Then
             FBD.ShowDialog()
             If FBD.CheckBox6.Checked <> True Then
                 GoTo 100

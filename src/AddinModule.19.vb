@@ -103,13 +103,13 @@ Partial Public Class AddinModule
 #Region "Chart and Worksheet Subroutines"
     Private Sub AdxRibbonButton8_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles AdxRibbonButton8.OnClick
         Dim EC As Excel.Range
-        Dim CurrentWSheet As Excel.Worksheet = ExcelApp.ActiveSheet
+        Dim CurrentWSheet As Excel.Worksheet = TryCast(ExcelApp.ActiveSheet, Excel.Worksheet)
 
-        EC = CurrentWSheet.Range("A1")
+        EC = CurrentWSheet?.Range("A1")
 
         ' B3 must hold one of these two titles exactly. Any other value, including an empty cell,
         ' shows the message and leaves without opening the dialog.
-        If EC.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Or EC.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(EC?.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Or CStr(EC?.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
         Else
             MsgBox("This charting is only available for the harmonic and time history excitation solutions.", MsgBoxStyle.OkOnly)
             Exit Sub
@@ -120,11 +120,11 @@ Partial Public Class AddinModule
 
     Private Sub AdxCommandBarButton8_Click(ByVal sender As System.Object) Handles AdxCommandBarButton8.Click
         Dim EC As Excel.Range
-        Dim CurrentWSheet As Excel.Worksheet = ExcelApp.ActiveSheet
+        Dim CurrentWSheet As Excel.Worksheet = TryCast(ExcelApp.ActiveSheet, Excel.Worksheet)
 
-        EC = CurrentWSheet.Range("A1")
+        EC = CurrentWSheet?.Range("A1")
 
-        If EC.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Or EC.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(EC?.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Or CStr(EC?.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
         Else
             MsgBox("This charting is only available for the harmonic and time history excitation solutions.", MsgBoxStyle.OkOnly)
             Exit Sub

@@ -459,15 +459,14 @@ Partial Public Class AddinModule
     Private Sub AdxRibbonButton7_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles AdxRibbonButton7.OnClick
         Dim ws As Excel.Worksheet
         Dim rng1 As Excel.Range
-        ' CType throws InvalidCastException when the active sheet is a chart sheet rather than
-        ' a worksheet.
-        ws = CType(ExcelApp.ActiveSheet, Excel.Worksheet)
-        rng1 = CType(ws.Range("A1"), Excel.Range)
+        ' A chart sheet gives no worksheet, so no B3 to read, and gets the message below.
+        ws = TryCast(ExcelApp.ActiveSheet, Excel.Worksheet)
+        rng1 = CType(ws?.Range("A1"), Excel.Range)
 
         ' Cells(3, 2) is relative to A1, so this reads B3. Only a sheet whose B3 exactly
         ' matches one of these two titles goes on to the dialog. An empty B3 matches neither,
         ' so the message is shown.
-        If rng1.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Or rng1.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(rng1?.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Or CStr(rng1?.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
         Else
 
             MsgBox("This charting option is only available for the harmonic and time history excitation solutions.")
@@ -483,10 +482,10 @@ Partial Public Class AddinModule
     Private Sub AdxCommandBarButton7_Click(ByVal sender As System.Object) Handles AdxCommandBarButton7.Click
         Dim ws As Excel.Worksheet
         Dim rng1 As Excel.Range
-        ws = CType(ExcelApp.ActiveSheet, Excel.Worksheet)
-        rng1 = CType(ws.Range("A1"), Excel.Range)
+        ws = TryCast(ExcelApp.ActiveSheet, Excel.Worksheet)
+        rng1 = CType(ws?.Range("A1"), Excel.Range)
 
-        If rng1.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Or rng1.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(rng1?.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Or CStr(rng1?.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
         Else
 
             MsgBox("This charting option is only available for the harmonic and time history excitation solutions.")

@@ -32,7 +32,7 @@ Partial Public Class AddinModule
         ' Cells(3, 2) is B3, Cells(6, 3) is C6 and Cells(40, 9) is I40.
         aRange = aWorksheet.Range("A1")
         ' see if the  Frame module is already loaded
-        If (aRange.Cells(3, 2).value = "Static 2D Frame Module") Then
+        If (CStr(aRange.Cells(3, 2).value) = "Static 2D Frame Module") Then
             ' Each of the four title checks asks the same question. Only the exact text in B3
             ' decides which block runs.
             aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
@@ -63,7 +63,7 @@ Partial Public Class AddinModule
         End If
 
         ' see if the Frame module is already loaded
-        If (aRange.Cells(3, 2).value = "Modal 2D Frame Module") Then
+        If (CStr(aRange.Cells(3, 2).value) = "Modal 2D Frame Module") Then
             aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
@@ -86,7 +86,7 @@ Partial Public Class AddinModule
         End If
         ' The harmonic title gets the same prompt, with the same Yes and No paths as the blocks
         ' above.
-        If (aRange.Cells(3, 2).value = "Harmonic Excitation 2D Frame Module") Then
+        If (CStr(aRange.Cells(3, 2).value) = "Harmonic Excitation 2D Frame Module") Then
             aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
@@ -109,7 +109,7 @@ Partial Public Class AddinModule
         End If
 
         ' see if the Frame module is already loaded
-        If (aRange.Cells(3, 2).value = "Time History Excitation 2D Frame Module") Then
+        If (CStr(aRange.Cells(3, 2).value) = "Time History Excitation 2D Frame Module") Then
             aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"

@@ -346,9 +346,8 @@ Partial Public Class AddinModule
 
         Cantname = Ws.Name
 
-        ' Deleting a chart that is not present raises an error, which Resume Next skips. The
-        ' setting stays in force for the rest of the routine, so later runtime errors continue
-        ' at the next statement rather than reaching Errhandler.
+        ' Deleting a chart that is not present raises an error, which Resume Next skips. After
+        ' the last one, later runtime errors go to Errhandler again.
         On Error Resume Next
         Ws.ChartObjects("X-Deflection 2D Frame").Delete()
         On Error Resume Next
@@ -383,6 +382,7 @@ Partial Public Class AddinModule
         Ws.ChartObjects("2D Frame Top Stress").Delete()
         On Error Resume Next
         Ws.ChartObjects("2D Frame Bottom Stress").Delete()
+        On Error GoTo Errhandler
 
         '********************************
         PinNodeNameX = 0
@@ -965,6 +965,7 @@ Partial Public Class AddinModule
             End If
             If Modulus(ii) <= 0 Then
                 MsgBox("Modulus must be > 0")
+                GoTo 100
             End If
 
             If IsNothing(lrng.Cells(6 + RowCtr, 8).Value) Then
@@ -1821,10 +1822,11 @@ Partial Public Class AddinModule
             ForceVal(ii) = lrng.Cells(77 + ii, 3).Value
         Next
 
-        MinTimeInc = TimeVal(2) - TimeVal(1)
-        ' The smallest gap between consecutive input times. It feeds only the default step.
-        For ii = 2 To NumForce - 1
-            If MinTimeInc > TimeVal(ii + 1) - TimeVal(ii) Then
+        MinTimeInc = TimeVal(NumForce) - TimeVal(1)
+        ' The smallest gap between consecutive input times, leaving out the zero gap of two
+        ' equal times (a jump in the force). It feeds only the default step.
+        For ii = 1 To NumForce - 1
+            If TimeVal(ii + 1) > TimeVal(ii) And MinTimeInc > TimeVal(ii + 1) - TimeVal(ii) Then
                 MinTimeInc = TimeVal(ii + 1) - TimeVal(ii)
             End If
         Next
@@ -1859,9 +1861,9 @@ Partial Public Class AddinModule
         ReDim DampMat(5, 5)
         For ii = 1 To NumSel
             For nn = 1 To NumSel
-                ' Every entry in row ii is 2·ζ·ω with ω = 2π·Freq(ii), where 6.28318 ≈ 2π.
-                ' Example: ζ 0.05 at 2 Hz gives 2·0.05·12.566 ≈ 1.257.
-                DampMat(ii, nn) = 2 * DampRatio * Freq(ii) * 6.28318
+                ' The diagonal entry of row ii is 2·ζ·ω with ω = 2π·Freq(ii), where 6.28318 ≈ 2π;
+                ' the modes stay uncoupled. Example: ζ 0.05 at 2 Hz gives 2·0.05·12.566 ≈ 1.257.
+                If nn = ii Then DampMat(ii, nn) = 2 * DampRatio * Freq(ii) * 6.28318
             Next
         Next
 
@@ -2171,7 +2173,7 @@ Partial Public Class AddinModule
                     GoTo 100
                 End If
             End If
-            If ii = 2 * NumSteps / 5 And ProgStage = 1 Then
+            If ii > 2 * NumSteps / 5 And ProgStage = 1 Then
                 ProgStage = 2
                 For pgi = 1 To 10
                     UF32.ProgressBar1.PerformStep()
@@ -2181,7 +2183,7 @@ Partial Public Class AddinModule
                     GoTo 100
                 End If
             End If
-            If ii = 3 * NumSteps / 5 And ProgStage = 2 Then
+            If ii > 3 * NumSteps / 5 And ProgStage = 2 Then
                 ProgStage = 3
                 For pgi = 1 To 10
                     UF32.ProgressBar1.PerformStep()
@@ -2191,7 +2193,7 @@ Partial Public Class AddinModule
                     GoTo 100
                 End If
             End If
-            If ii = 4 * NumSteps / 5 And ProgStage = 3 Then
+            If ii > 4 * NumSteps / 5 And ProgStage = 3 Then
                 ProgStage = 4
                 For pgi = 1 To 10
                     UF32.ProgressBar1.PerformStep()
@@ -2455,12 +2457,14 @@ Partial Public Class AddinModule
 
 100:
         ' Common exit for completion, cancel and validation failures; screen updating is
-        ' restored on every path that reaches it.
+        ' restored and the progress form closed on every path that reaches it.
         ExcelApp.ScreenUpdating = True
+        UF32?.Close()
         Exit Sub
 
-' Reached only for runtime errors raised before the first Resume Next.
+' Reached for runtime errors raised outside the chart deletions.
 Errhandler:
+        UF32?.Close()
         TF3 = "Input Error"
         Style = MsgBoxStyle.Critical
         Bbb = "2D Frame"

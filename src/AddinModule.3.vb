@@ -21,7 +21,7 @@ Partial Public Class AddinModule
 
             ' B3 holds the module title. Any of the four 2D frame module titles triggers the offer
             ' to reuse the existing sheet.
-            If .Range("A1").Cells(3, 2).Value = "Static 2D Frame Module" Then
+            If CStr(.Range("A1").Cells(3, 2).Value) = "Static 2D Frame Module" Then
                 Dim x As String = "Do you want to use the current 2D frame static module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
@@ -52,7 +52,7 @@ Partial Public Class AddinModule
 
             ' A modal sheet is converted in place. Either Yes or No overwrites its title with the
             ' static title, so the other module no longer recognizes it.
-            If .Range("A1").Cells(3, 2).Value = "Modal 2D Frame Module" Then
+            If CStr(.Range("A1").Cells(3, 2).Value) = "Modal 2D Frame Module" Then
                 Dim x As String = "Do you want to use the current 2D frame modal module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
@@ -78,7 +78,7 @@ Partial Public Class AddinModule
 
             ' Each branch above either jumps or exits, so this check is reached only when B3
             ' matched none of the earlier titles.
-            If .Range("A1").Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Then
+            If CStr(.Range("A1").Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then
                 Dim x As String = "Do you want to use the current 2D frame harmonic excitation module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
@@ -102,7 +102,7 @@ Partial Public Class AddinModule
                 End If
             End If
 
-            If .Range("A1").Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+            If CStr(.Range("A1").Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
                 Dim x As String = "Do you want to use the current 2D frame transient module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _

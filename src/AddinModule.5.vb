@@ -26,7 +26,7 @@ Partial Public Class AddinModule
       ' Cell B3 holds the marker naming the module that last set up this sheet. Each of the four
       ' known markers gets its own prompt, and every answer except Cancel rewrites it to the modal
       ' marker.
-      If rng.Cells(3, 2).Value = "Static 2D Frame Module" Then
+      If CStr(rng.Cells(3, 2).Value) = "Static 2D Frame Module" Then
          Msg = "Do you want to use the current 2D frame static module data?" & vbCrLf & vbCrLf _
                  & "'yes' will clear previous results but keep the input" & vbCrLf _
                  & "'no' will clear previous results and input" & vbCrLf _
@@ -60,7 +60,7 @@ Partial Public Class AddinModule
          End If
       End If
       ' This is reached directly only when B3 already held the modal marker.
-      If rng.Cells(3, 2).Value = "Modal 2D Frame Module" Then
+      If CStr(rng.Cells(3, 2).Value) = "Modal 2D Frame Module" Then
          Msg = "Do you want to use the current 2D frame modal module data?" & vbCrLf & vbCrLf _
                  & "'yes' will clear previous results but keep the input" & vbCrLf _
                  & "'no' will clear previous results and input" & vbCrLf _
@@ -90,7 +90,7 @@ Partial Public Class AddinModule
          End If
       End If
       ' A harmonic excitation sheet is converted to modal. Its frame input can be kept.
-      If rng.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Then
+      If CStr(rng.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then
            Msg = "Do you want to use the current 2D frame harmonic excitation module data?" & vbCrLf & vbCrLf _
                    & "'yes' will clear previous results but keep the input" & vbCrLf _
                    & "'no' will clear previous results and input" & vbCrLf _
@@ -120,7 +120,7 @@ Partial Public Class AddinModule
            End If
       End If
       ' A time history sheet is treated the same way as the harmonic case.
-      If rng.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+      If CStr(rng.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
            Msg = "Do you want to use the current 2D frame module data?" & vbCrLf & vbCrLf _
                    & "'yes' will clear previous results but keep the input" & vbCrLf _
                    & "'no' will clear previous results and input" & vbCrLf _

@@ -22,7 +22,7 @@ Partial Public Class AddinModule
         Dim j As Integer
 
         ' Arrange the spreadsheet for the frame analysis
-        If data.Cells(3, 2).Value = "Static 2D Frame Module" Then
+        If CStr(data.Cells(3, 2).Value) = "Static 2D Frame Module" Then
             Dim msg As String = "Do you want to use the current 2D frame static module data?" & vbCrLf & vbCrLf & "'yes' will clear previous results but keep the input" & vbCrLf & "'no' will clear previous results and input" & vbCrLf & "'cancel' will not change the worksheet"
             Dim style As MsgBoxStyle = MsgBoxStyle.YesNoCancel
             Dim title As String = "2D Frame Template"
@@ -51,7 +51,7 @@ Partial Public Class AddinModule
             End If
         End If
 
-        If data.Cells(3, 2).Value = "Modal 2D Frame Module" Then
+        If CStr(data.Cells(3, 2).Value) = "Modal 2D Frame Module" Then
             Dim msg As String = "Do you want to use the current 2D frame modal module data?" & vbCrLf & vbCrLf & "'yes' will clear previous results but keep the input" & vbCrLf & "'no' will clear previous results and input" & vbCrLf & "'cancel' will not change the worksheet"
             Dim style As MsgBoxStyle = MsgBoxStyle.YesNoCancel
             Dim title As String = "2D Frame Template"
@@ -78,7 +78,7 @@ Partial Public Class AddinModule
 
         ' Re-running the command on a harmonic sheet gives the same choice. The label is rewritten
         ' unchanged.
-        If data.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Then
+        If CStr(data.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then
             Dim msg As String = "Do you want to use the current 2D frame harmonic excitation module data?" & vbCrLf & vbCrLf & "'yes' will clear previous results but keep the input" & vbCrLf & "'no' will clear previous results and input" & vbCrLf & "'cancel' will not change the worksheet"
             Dim style As MsgBoxStyle = MsgBoxStyle.YesNoCancel
             Dim title As String = "2D Frame Template"
@@ -105,7 +105,7 @@ Partial Public Class AddinModule
 
         ' This prompt is the same as the others, so the four module names can be handled in any
         ' order as long as each branch ends in Exit Sub or GoTo.
-        If data.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(data.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
             Dim msg As String = "Do you want to use the current 2D frame module data?" & vbCrLf & vbCrLf & "'yes' will clear previous results but keep the input" & vbCrLf & "'no' will clear previous results and input" & vbCrLf & "'cancel' will not change the worksheet"
             Dim style As MsgBoxStyle = MsgBoxStyle.YesNoCancel
             Dim title As String = "2D Frame Template"

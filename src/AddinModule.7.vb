@@ -38,7 +38,7 @@ Partial Public Class AddinModule
 
         ' B3 holds the module label; it is compared by exact text, so any other spelling skips the
         ' prompt and keeps all existing data.
-        If RngMod.Cells(3, 2).Value = "Static 2D Frame Module" Then
+        If CStr(RngMod.Cells(3, 2).Value) = "Static 2D Frame Module" Then
             Message = "Do you want to use the current 2D frame static module data?" & vbCrLf & vbCrLf & _
                 "'yes' will clear previous results but keep the input" & vbCrLf & _
                 "'no' will clear previous results and input" & vbCrLf & _
@@ -50,18 +50,20 @@ Partial Public Class AddinModule
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.No Then
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
                 ClearPriorInput()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.Cancel Then
                 ' Leaves before anything on the sheet is changed.
                 Exit Sub
             End If
         End If
 
-        If RngMod.Cells(3, 2).Value = "Modal 2D Frame Module" Then
+        If CStr(RngMod.Cells(3, 2).Value) = "Modal 2D Frame Module" Then
             Message = "Do you want to use the current 2D frame modal module data?" & vbCrLf & vbCrLf & _
                 "'yes' will clear previous results but keep the input" & vbCrLf & _
                 "'no' will clear previous results and input" & vbCrLf & _
@@ -73,17 +75,19 @@ Partial Public Class AddinModule
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.No Then
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
                 ClearPriorInput()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.Cancel Then
                 Exit Sub
             End If
         End If
 
-        If RngMod.Cells(3, 2).Value = "Harmonic Excitation 2D Frame Module" Then
+        If CStr(RngMod.Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then
             Message = "Do you want to use the current 2D frame harmonic excitation module data?" & vbCrLf & vbCrLf & _
                 "'yes' will clear previous results but keep the input" & vbCrLf & _
                 "'no' will clear previous results and input" & vbCrLf & _
@@ -95,19 +99,19 @@ Partial Public Class AddinModule
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.No Then
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
                 ClearPriorInput()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.Cancel Then
                 Exit Sub
             End If
         End If
 
-        ' The earlier blocks rewrite B3 to this label on Yes or No, so a sheet that matched one of
-        ' them is asked again here before the template runs.
-        If RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module" Then
+        If CStr(RngMod.Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
             Message = "Do you want to use the current 2D frame module data?" & vbCrLf & vbCrLf & _
                 "'yes' will clear previous results but keep the input" & vbCrLf & _
                 "'no' will clear previous results and input" & vbCrLf & _
@@ -119,11 +123,13 @@ Partial Public Class AddinModule
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.No Then
                 RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
                 ClearPriorResults()
                 ClearCharts()
                 ClearPriorInput()
+                GoTo FormatSheet
             ElseIf Answer = MsgBoxResult.Cancel Then
                 Exit Sub
             End If
@@ -141,10 +147,10 @@ Partial Public Class AddinModule
             Exit Sub
         End If
 
-        ' Written again so a sheet whose B3 held none of the four labels is also tagged as this
-        ' module.
+        ' A sheet whose B3 held none of the four labels is tagged as this module here.
         RngMod.Cells(3, 2).Value = "Time History Excitation 2D Frame Module"
 
+FormatSheet:
         'Clears the PostView module cells and improves formatting
         'Clear out the results cells prior
         RngDel = MySheet.Application.Range("P3:P3")
