@@ -518,7 +518,7 @@ Partial Public Class AddinModule
 
             'draw lines denoting spring constants for each node
             k_max = 0
-            k_min = 0
+            k_min = Double.MaxValue
             k_average = 0
             count = 0
             For I = 1 To K_
@@ -693,7 +693,7 @@ Partial Public Class AddinModule
             ' against other rotational springs.
             k_max = 0
             k_average = 0
-            k_min = 0
+            k_min = Double.MaxValue
             count = 0
             For I = 1 To K_
                 If IsNothing(r.Cells(36 + I, 13).Value) Then
@@ -952,7 +952,7 @@ Partial Public Class AddinModule
                     ChartVal.SeriesCollection(n_w + 2 + n_m + n_fy + n_fx + n_kr + n_ky + n_kx + L_).Values = pos_y
                     ChartVal.SeriesCollection(n_w + 2 + n_m + n_fy + n_fx + n_kr + n_ky + n_kx + L_).Format.Line.Weight = 6.0F
                     ChartVal.SeriesCollection(n_w + 2 + n_m + n_fy + n_fx + n_kr + n_ky + n_kx + L_).Border.Color = RGB(0, 0, 0) 'black
-                    ChartVal.SeriesCollection(n_w + 2 + n_m + n_fy + n_fx + n_kr + n_ky + n_kx + L_).MarkerStyle = CType(ExcelApp, Object).xlMarkerStyleSquare
+                    ChartVal.SeriesCollection(n_w + 2 + n_m + n_fy + n_fx + n_kr + n_ky + n_kx + L_).MarkerStyle = Excel.XlMarkerStyle.xlMarkerStyleSquare
                 End If
             Next
 

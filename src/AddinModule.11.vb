@@ -249,7 +249,7 @@ Partial Public Class AddinModule
 			
 			AR(i) = CellRange.Cells(5 + i, 9).Value
 			If i > 1 Then
-				If AR(i) = 0 Then AR(i) = E(i - 1)
+				If AR(i) = 0 Then AR(i) = AR(i - 1)
 			End If
 			
 			Alpha(i) = CellRange.Cells(5 + i, 10).Value
@@ -836,9 +836,7 @@ Partial Public Class AddinModule
 		
 		'springs in x and y direction
 		MaxSpring = 0.0
-		' MinSpring starts at 0 and negative rates abort the run, so it stays 0. The thinnest band
-		' is therefore every rate below half the average.
-		MinSpring = 0.0
+		MinSpring = Double.MaxValue
 		AverageSpring = 0.0
 		Counter = 0
 		For i = 1 To NumberOfNodes
@@ -1027,7 +1025,7 @@ Partial Public Class AddinModule
 		' The rotational-spring statistics are reset, so their line weights are banded separately
 		' from the X and Y springs.
 		AverageSpring = 0.0
-		MinSpring = 0.0
+		MinSpring = Double.MaxValue
 		Counter = 0
 		For i = 1 To NumberOfNodes
 			If IsNothing(CellRange.Cells(36 + i, 13).Value) Then
@@ -1112,8 +1110,8 @@ Partial Public Class AddinModule
 		
 		'concentrated node moments
 		MaxMoment = 0.0
-		' MinMoment starts at 0 and only absolute values are compared against it, so it stays 0.
-		MinMoment = 0.0
+		' Only absolute values are compared against MinMoment.
+		MinMoment = Double.MaxValue
 		AverageMoment = 0.0
 		Counter = 0
 		For i = 1 To NumberOfNodes
@@ -1128,7 +1126,7 @@ Partial Public Class AddinModule
 				If MinMoment > System.Math.Abs(Mz(i)) Then
 					MinMoment = System.Math.Abs(Mz(i))
 				End If
-				AverageMoment = (AverageMoment * (Counter - 1) + Mz(i)) / Counter
+				AverageMoment = (AverageMoment * (Counter - 1) + System.Math.Abs(Mz(i))) / Counter
 			End If
 		Next 
 		

@@ -353,7 +353,7 @@ Partial Public Class AddinModule
 			EIOT(i) = AMOT(i) * AIOT(i)
 			VICED(i) = ActiveRange.Cells(5 + i, 9).Value
 			If i > 1 Then
-				If VICED(i) = 0.0# Then VICED(i) = AMOT(i - 1)
+				If VICED(i) = 0.0# Then VICED(i) = VICED(i - 1)
 			End If
 
 			VJCED(i) = ActiveRange.Cells(5 + i, 10).Value
@@ -891,9 +891,7 @@ Partial Public Class AddinModule
 
 		' spring rates in x
 		MaxSpring = 0.0#
-		' MinSpring starts at 0 and negative rates are rejected, so it stays 0 and the lower
-		' weight cut is half the mean.
-		MinSpring = 0.0#
+		MinSpring = Double.MaxValue
 		AvgSpring = 0.0#
 		' Count is not reset between the x and y loops. The mean covers every filled x and y
 		' spring cell, including entered zeros, which draw no spring.
@@ -1074,7 +1072,7 @@ Partial Public Class AddinModule
 		' Rotational springs get their own statistics, so their weights are not compared with x
 		' and y rates.
 		AvgSpring = 0.0#
-		MinSpring = 0.0#
+		MinSpring = Double.MaxValue
 		Count = 0
 		For i = 1 To NumNodes
 			If IsNothing(ActiveRange.Cells(36 + i, 13).Value) Then
@@ -1156,8 +1154,8 @@ Partial Public Class AddinModule
 
 		' nodal moments
 		MaxMoment = 0.0#
-		' MinMoment starts at 0 and only magnitudes are compared, so it stays 0.
-		MinMoment = 0.0#
+		' Only magnitudes are compared against MinMoment.
+		MinMoment = Double.MaxValue
 		AvgMoment = 0.0#
 		Count = 0
 		For i = 1 To NumNodes
@@ -1168,7 +1166,7 @@ Partial Public Class AddinModule
 				Count = Count + 1
 				If MaxMoment < Math.Abs(NodeMoment(i)) Then MaxMoment = Math.Abs(NodeMoment(i))
 				If MinMoment > Math.Abs(NodeMoment(i)) Then MinMoment = Math.Abs(NodeMoment(i))
-				AvgMoment = (AvgMoment * (Count - 1) + NodeMoment(i)) / Count
+				AvgMoment = (AvgMoment * (Count - 1) + Math.Abs(NodeMoment(i))) / Count
 			End If
 		Next
 

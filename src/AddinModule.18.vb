@@ -97,7 +97,7 @@ Partial Public Class AddinModule
         FBD1 = New FrameCharts4
         ' Modal results need a mode number from the dialog. CheckBox6 acts as the go-ahead,
         ' and leaving it unchecked exits without drawing. Later boxes override earlier ones,
-        ' so with several checked the highest mode wins; with none checked, mode stays 0.
+        ' so with several checked the highest mode wins; with none checked, nothing is drawn.
         If CStr(r.Cells.Item(3, 2).Value) = "Modal 2D Frame Module" Then
             FBD.ShowDialog()
             If FBD.CheckBox6.Checked <> True Then
@@ -108,6 +108,7 @@ Partial Public Class AddinModule
             If FBD.CheckBox3.Checked = True Then mode = 3
             If FBD.CheckBox4.Checked = True Then mode = 4
             If FBD.CheckBox5.Checked = True Then mode = 5
+            If mode = 0 Then GoTo 100
         End If
         On Error GoTo 200 'takes care of any bad input or output specification data inputs
         sheetfca = Sheet1.Name
@@ -845,7 +846,7 @@ Partial Public Class AddinModule
                     ' x springs, z springs, rotational springs, and concentrated weights. Each
                     ' block below offsets its index by the counts of the blocks before it, so
                     ' inserting or reordering a block changes every later index.
-                    If stepIdx = 0 Then frameChart.SeriesCollection.NewSeries()
+                    If stepIdx = 0 And cycle = 1 Then frameChart.SeriesCollection.NewSeries()
                     frameChart.SeriesCollection(elemSeries + baseSeries).XValues = xVals
                     frameChart.SeriesCollection(elemSeries + baseSeries).Values = yVals
                     frameChart.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
@@ -857,21 +858,21 @@ Partial Public Class AddinModule
                 ReDim yVals(0)
                 xVals(0) = minX - 0.05 * (maxX - minX)
                 yVals(0) = minZ - 0.05 * (maxZ - minZ)
-                If stepIdx = 0 Then frameChart.SeriesCollection.NewSeries()
+                If stepIdx = 0 And cycle = 1 Then frameChart.SeriesCollection.NewSeries()
                 frameChart.SeriesCollection(1 + elemSeries + baseSeries).XValues = xVals
                 frameChart.SeriesCollection(1 + elemSeries + baseSeries).Values = yVals
                 frameChart.SeriesCollection(1 + elemSeries + baseSeries).Format.Line.Weight = 2.0F
                 frameChart.SeriesCollection(1 + elemSeries + baseSeries).Border.Color = RGB(128, 0, 128)
                 xVals(0) = maxX + 0.05 * (maxX - minX)
                 yVals(0) = maxZ + 0.05 * (maxZ - minZ)
-                If stepIdx = 0 Then frameChart.SeriesCollection.NewSeries()
+                If stepIdx = 0 And cycle = 1 Then frameChart.SeriesCollection.NewSeries()
                 frameChart.SeriesCollection(2 + elemSeries + baseSeries).XValues = xVals
                 frameChart.SeriesCollection(2 + elemSeries + baseSeries).Values = yVals
                 frameChart.SeriesCollection(2 + elemSeries + baseSeries).Format.Line.Weight = 2.0F
                 frameChart.SeriesCollection(2 + elemSeries + baseSeries).Border.Color = RGB(128, 0, 128)
                 'translational spring rates
                 springMax = 0
-                springMin = 0
+                springMin = Double.MaxValue
                 springAvg = 0
                 cnt = 0
                 For idx = 1 To numNodes
@@ -968,7 +969,7 @@ Partial Public Class AddinModule
                             xVals(7) = nodeX(idx) - 6 * iconSize
                             xVals(8) = nodeX(idx) - 6 * iconSize
                         End If
-                        If stepIdx = 0 Then
+                        If stepIdx = 0 And cycle = 1 Then
                             frameChart.SeriesCollection.NewSeries()
                         End If
                         frameChart.SeriesCollection(xSpringCount + 2 + elemSeries + baseSeries).XValues = xVals
@@ -1039,7 +1040,7 @@ Partial Public Class AddinModule
                             xVals(7) = nodeX(idx) + 1.5 * iconSize + nodeDx(idx)
                             xVals(8) = nodeX(idx) - 1.5 * iconSize + nodeDx(idx)
                         End If
-                        If stepIdx = 0 Then
+                        If stepIdx = 0 And cycle = 1 Then
                             frameChart.SeriesCollection.NewSeries()
                         End If
                         frameChart.SeriesCollection(zSpringCount + xSpringCount + 2 + elemSeries + baseSeries).XValues = xVals
@@ -1060,7 +1061,7 @@ Partial Public Class AddinModule
                 'rotational spring rates
                 springMax = 0
                 springAvg = 0
-                springMin = 0
+                springMin = Double.MaxValue
                 cnt = 0
                 For idx = 1 To numNodes
                     If IsNothing(r.Cells.Item(36 + idx, 13).Value) = True Then
@@ -1124,7 +1125,7 @@ Partial Public Class AddinModule
                         xVals(14) = nodeX(idx) + 1.6 * iconSize + nodeDx(idx)
                         xVals(15) = nodeX(idx) + 1.6 * iconSize + nodeDx(idx)
                         xVals(16) = nodeX(idx) + 1.6 * iconSize + nodeDx(idx)
-                        If stepIdx = 0 Then
+                        If stepIdx = 0 And cycle = 1 Then
                             frameChart.SeriesCollection.NewSeries()
                         End If
                         frameChart.SeriesCollection(rSpringCount + zSpringCount + xSpringCount + 2 + elemSeries + baseSeries).XValues = xVals
@@ -1179,7 +1180,7 @@ Partial Public Class AddinModule
                         xVals(2) = nodeX(idx) + iconSize + nodeDx(idx)
                         xVals(3) = nodeX(idx) + iconSize + nodeDx(idx)
                         xVals(4) = nodeX(idx) - iconSize + nodeDx(idx)
-                        If stepIdx = 0 Then
+                        If stepIdx = 0 And cycle = 1 Then
                             frameChart.SeriesCollection.NewSeries()
                         End If
                         ' The weight index includes the support counts as offsets, so supports
@@ -1221,6 +1222,8 @@ Partial Public Class AddinModule
 100:
         ' Normal exit, reached after the animation ends, on a validation message, or when the
         ' user stops or cancels.
+        FBD1.Close()
+        FBD.Dispose()
         Exit Sub
 200:        'error message for input error
         errText = "Input Error"

@@ -512,6 +512,7 @@ Partial Public Class AddinModule
 
         Else
             ' Leaving here skips label 100, so screen updating is not touched on this path.
+            aFormDialog.Dispose()
             Exit Sub
         End If
 
@@ -519,6 +520,7 @@ Partial Public Class AddinModule
 100:
         ' turn on screen updating
         ExcelApp.ScreenUpdating = True
+        aFormDialog?.Dispose()
         ' This Exit Sub keeps the normal path from running on into ErrorHandler.
         Exit Sub
 
@@ -531,6 +533,7 @@ ErrorHandler:
         aYNResponse = MsgBox(aResponse, aStyle, aTitle)
         ' Screen updating is turned back on here, as it is on the normal exit at label 100.
         ExcelApp.ScreenUpdating = True
+        aFormDialog?.Dispose()
 
     End Sub
 End Class

@@ -2460,11 +2460,13 @@ Partial Public Class AddinModule
         ' restored and the progress form closed on every path that reaches it.
         ExcelApp.ScreenUpdating = True
         UF32?.Close()
+        UF31?.Dispose()
         Exit Sub
 
 ' Reached for runtime errors raised outside the chart deletions.
 Errhandler:
         UF32?.Close()
+        UF31?.Dispose()
         TF3 = "Input Error"
         Style = MsgBoxStyle.Critical
         Bbb = "2D Frame"

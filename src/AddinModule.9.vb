@@ -866,7 +866,7 @@ Partial Public Class AddinModule
         Next
 
         Zmax = 0.0#
-        Zmin = 0.0#
+        Zmin = Double.MaxValue
         Zave = 0.0#
         t = 0
 
@@ -884,8 +884,6 @@ Partial Public Class AddinModule
                 End If
                 t = t + 1
                 If Zmax < ZZZ(i) Then Zmax = ZZZ(i)
-                ' Zmin starts at 0 and rates are never negative, so it stays 0. The lower
-                ' line-weight split is therefore half the mean.
                 If Zmin > ZZZ(i) Then Zmin = ZZZ(i)
                 Zave = (Zave * (t - 1) + ZZZ(i)) / t
             End If
@@ -960,9 +958,8 @@ Partial Public Class AddinModule
                 ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).XValues = curvex
                 ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Values = curvey
                 ch.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
-                ' Example with rates 100 and 300: the mean is 200 and the splits are 100 and 250.
-                ' The first spring is drawn medium because the lower bound is inclusive, and the
-                ' second thick.
+                ' Example with rates 100 and 300: the mean is 200 and the splits are 150 and 250.
+                ' The first spring is drawn thin and the second thick.
                 If ZZZ(i) < (Zave + Zmin) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 1.0F
                 If ZZZ(i) >= (Zave + Zmin) / 2.0# And ZZZ(i) <= (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 2.0F
                 If ZZZ(i) > (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 3.0#
@@ -1039,7 +1036,7 @@ Partial Public Class AddinModule
         ' the translational springs.
         Zmax = 0.0#
         Zave = 0.0#
-        Zmin = 0.0#
+        Zmin = Double.MaxValue
         t = 0
 
         For i = 1 To zz Step 1
@@ -1111,7 +1108,7 @@ Partial Public Class AddinModule
         Next
 
         Mmax = 0.0#
-        Mmin = 0.0#
+        Mmin = Double.MaxValue
         Mave = 0.0#
         t = 0
 
@@ -1121,10 +1118,10 @@ Partial Public Class AddinModule
             Else
                 mj(i) = rng.Cells(36 + i, 10).Value
                 t = t + 1
-                ' Mmax and Mmin compare magnitudes, and Mmin starts at 0, so it stays 0.
+                ' Mmax and Mmin compare magnitudes.
                 If Mmax < Math.Abs(mj(i)) Then Mmax = Math.Abs(mj(i))
                 If Mmin > Math.Abs(mj(i)) Then Mmin = Math.Abs(mj(i))
-                Mave = (Mave * (t - 1) + mj(i)) / t
+                Mave = (Mave * (t - 1) + Math.Abs(mj(i))) / t
             End If
         Next
 

@@ -109,6 +109,7 @@ Partial Public Class AddinModule
                 Dim objChdeter As Excel.Chart = objChreports.Chart
                 objChdeter.Parent.Name = ChartNames(nn)
 
+                On Error GoTo VariableError
                 For jj = 1 To q
                     Dim DeterPointA(10) As Double
                     Dim DeterPointB(10) As Double
@@ -125,6 +126,7 @@ Partial Public Class AddinModule
                     objChdeter.SeriesCollection(jj).XValues = DeterPointA
                     objChdeter.SeriesCollection(jj).Values = DeterPointB
                 Next
+                On Error Resume Next
                 objChdeter.ChartType = 75
 
                 For jj = 1 To q
@@ -156,6 +158,7 @@ Partial Public Class AddinModule
 100:
 
         ExcelApp.ScreenUpdating = True
+        FrameChartsForm.Dispose()
 
         ' The view moves to row 10 of the first column past columns A to N plus one chart width
         ' plus 25, no further than column AN.
@@ -184,6 +187,7 @@ VariableError:
         Title = "2D Frame"
         Response = MsgBox(Msg, Style, Title)
         ExcelApp.ScreenUpdating = True
+        FrameChartsForm.Dispose()
 
     End Sub
 
