@@ -520,7 +520,7 @@ Partial Public Class AddinModule
 100:
         ' turn on screen updating
         ExcelApp.ScreenUpdating = True
-        aFormDialog?.Dispose()
+        If Not aFormDialog Is Nothing Then aFormDialog.Dispose()
         ' This Exit Sub keeps the normal path from running on into ErrorHandler.
         Exit Sub
 
@@ -533,7 +533,7 @@ ErrorHandler:
         aYNResponse = MsgBox(aResponse, aStyle, aTitle)
         ' Screen updating is turned back on here, as it is on the normal exit at label 100.
         ExcelApp.ScreenUpdating = True
-        aFormDialog?.Dispose()
+        If Not aFormDialog Is Nothing Then aFormDialog.Dispose()
 
     End Sub
 End Class

@@ -1861,9 +1861,9 @@ Partial Public Class AddinModule
         ReDim DampMat(5, 5)
         For ii = 1 To NumSel
             For nn = 1 To NumSel
-                ' The diagonal entry of row ii is 2·ζ·ω with ω = 2π·Freq(ii), where 6.28318 ≈ 2π;
-                ' the modes stay uncoupled. Example: ζ 0.05 at 2 Hz gives 2·0.05·12.566 ≈ 1.257.
-                If nn = ii Then DampMat(ii, nn) = 2 * DampRatio * Freq(ii) * 6.28318
+                ' Every entry in row ii is 2·ζ·ω with ω = 2π·Freq(ii), where 6.28318 ≈ 2π.
+                ' Example: ζ 0.05 at 2 Hz gives 2·0.05·12.566 ≈ 1.257.
+                DampMat(ii, nn) = 2 * DampRatio * Freq(ii) * 6.28318
             Next
         Next
 
@@ -2459,14 +2459,14 @@ Partial Public Class AddinModule
         ' Common exit for completion, cancel and validation failures; screen updating is
         ' restored and the progress form closed on every path that reaches it.
         ExcelApp.ScreenUpdating = True
-        UF32?.Close()
-        UF31?.Dispose()
+        If Not UF32 Is Nothing Then UF32.Close()
+        If Not UF31 Is Nothing Then UF31.Dispose()
         Exit Sub
 
 ' Reached for runtime errors raised outside the chart deletions.
 Errhandler:
-        UF32?.Close()
-        UF31?.Dispose()
+        If Not UF32 Is Nothing Then UF32.Close()
+        If Not UF31 Is Nothing Then UF31.Dispose()
         TF3 = "Input Error"
         Style = MsgBoxStyle.Critical
         Bbb = "2D Frame"

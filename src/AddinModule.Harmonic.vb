@@ -179,8 +179,7 @@ Partial Public Class AddinModule
         ' block (rows 37-66, B-P, which here includes the frequency and phase columns O and P).
         Call ClearNonNumericInput(lrng, 15)
 
-        ' As in the time-history solve, Resume Next skips charts that are not present and stays
-        ' in force for the rest of the routine.
+        ' As in the time-history solve, Resume Next skips charts that are not present.
         On Error Resume Next
         For Each Bbb In New String() {"X-Deflection 2D Frame", "Y-Deflection 2D Frame", "Total Deflection 2D Frame", "Moment 2D Frame", "Shear 2D Frame", _
                                       "Axial Force 2D Frame", "(+) Side Stress 2D Frame", "(-) Side Stress 2D Frame", "Animated 2D Frame Deflections", _
@@ -188,6 +187,7 @@ Partial Public Class AddinModule
                                       "2D Frame Axial", "2D Frame Top Stress", "2D Frame Bottom Stress"}
             Ws.ChartObjects(Bbb).Delete()
         Next
+        On Error GoTo Errhandler
         Bbb = "2D Frame"
 
         '********************************
@@ -831,6 +831,8 @@ Partial Public Class AddinModule
         Within = MsgBox(TF3, Style, Bbb)
 
 100:
+        If Not UF32 Is Nothing Then UF32.Close()
+        If Not UF31 Is Nothing Then UF31.Dispose()
         ExcelApp.ScreenUpdating = True
         Exit Sub
 
@@ -839,6 +841,8 @@ Errhandler:
         Style = MsgBoxStyle.Critical
         Bbb = "2D Frame"
         Within = MsgBox(TF3, Style, Bbb)
+        If Not UF32 Is Nothing Then UF32.Close()
+        If Not UF31 Is Nothing Then UF31.Dispose()
         ExcelApp.ScreenUpdating = True
     End Sub
 

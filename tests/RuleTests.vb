@@ -26,21 +26,35 @@ Public Class RuleTests
         Near({375.0, 750.0, 1500.0, 0.0, 0.0}, {k(2, 2), k(2, 3), k(3, 3), k(3, 6), k(6, 6)})
     End Sub
 
-    ''' <summary>Two unit masses on springs k = 1 in a chain: omega^2 = (3 -/+ sqrt 5) / 2.</summary>
+    ''' <summary>
+    ''' Two unit masses on springs k = 1 in a chain: omega^2 = (3 -/+ sqrt 5) / 2. Then two unit
+    ''' masses whose frequencies lie close, K = [1, -0.01; -0.01, 1.02]: omega^2 = 1.01 -/+ sqrt 0.0002.
+    ''' </summary>
     <Fact>
     Public Sub EigenFindsBothModesOfTwoMassChain()
+        Dim f = Modes(2.0, -1.0, 1.0)
+        Assert.Equal(Math.Sqrt((3 - Math.Sqrt(5)) / 2) / (2 * Math.PI), CDbl(f.Item1(1)), 4)
+        Assert.Equal(Math.Sqrt((3 + Math.Sqrt(5)) / 2) / (2 * Math.PI), CDbl(f.Item1(2)), 4)
+        ' The first mode moves both masses the same way, the outer one (1 + sqrt 5) / 2 times as far.
+        Assert.Equal((1 + Math.Sqrt(5)) / 2, CDbl(f.Item2(2, 1)) / CDbl(f.Item2(1, 1)), 3)
+
+        f = Modes(1.0, -0.01, 1.02)
+        Dim low = 1.01 - Math.Sqrt(0.0002), high = 1.01 + Math.Sqrt(0.0002)
+        Assert.Equal(Math.Sqrt(low) / (2 * Math.PI), CDbl(f.Item1(1)), 0.0001)
+        Assert.Equal(Math.Sqrt(high) / (2 * Math.PI), CDbl(f.Item1(2)), 0.0001)
+        Assert.Equal((1 - low) / 0.01, CDbl(f.Item2(2, 1)) / CDbl(f.Item2(1, 1)), 0.01)
+    End Sub
+
+    ''' <summary>Frequencies and shapes of two unit masses with the stiffness [k11, k12; k12, k22].</summary>
+    Private Function Modes(k11 As Double, k12 As Double, k22 As Double) As Tuple(Of Object(), Object(,))
         Dim stiffness(2, 2) As Object, mass(2, 2) As Double
-        stiffness(1, 1) = 2.0 : stiffness(1, 2) = -1.0 : stiffness(2, 1) = -1.0 : stiffness(2, 2) = 1.0
+        stiffness(1, 1) = k11 : stiffness(1, 2) = k12 : stiffness(2, 1) = k12 : stiffness(2, 2) = k22
         mass(1, 1) = 1.0 : mass(2, 2) = 1.0
         Dim frequency(2) As Object
         Dim args As Object() = {2, 2, stiffness, mass, frequency, Nothing}
         host.Invoke("Eigen", args)
-        Dim f = CType(args(4), Object()), shapes = CType(args(5), Object(,))
-        Assert.Equal(Math.Sqrt((3 - Math.Sqrt(5)) / 2) / (2 * Math.PI), CDbl(f(1)), 4)
-        Assert.Equal(Math.Sqrt((3 + Math.Sqrt(5)) / 2) / (2 * Math.PI), CDbl(f(2)), 4)
-        ' The first mode moves both masses the same way, the outer one (1 + sqrt 5) / 2 times as far.
-        Assert.Equal((1 + Math.Sqrt(5)) / 2, CDbl(shapes(2, 1)) / CDbl(shapes(1, 1)), 3)
-    End Sub
+        Return Tuple.Create(CType(args(4), Object()), CType(args(5), Object(,)))
+    End Function
 
     ''' <summary>An undamped unit mass with omega = 2 under a unit step force: x = (1 - cos 2t) / 4.</summary>
     <Fact>

@@ -29,12 +29,31 @@ Public Class ShowTests
         Assert.Equal({10.0, 1.0}, {host("H6"), host("H7")})
     End Sub
 
-    <Fact>
-    Public Sub ShowAndSolveOnUnknownTitleSaySo()
+    <Theory>
+    <InlineData("Beam Module")>
+    <InlineData(5.0)>
+    Public Sub ShowSolveAndChartsOnUnknownTitleSaySo(title As Object)
         Dim host As New Host
-        host("B3") = "Beam Module"
+        host("B3") = title
         host.Press("Solve", Answer.Reply("OK"), Answer.Reply("OK"))
-        Assert.Equal({"2D Frame module title not recognized.  Please check.", "2D Frame module title not recognized.  Please check."}, host.Messages)
+        host.Press("Chart Result vs Position", Answer.Reply("OK"))
+        host.Press("Chart Result vs Time", Answer.Reply("OK"))
+        Assert.Equal({"2D Frame module title not recognized.  Please check.", "2D Frame module title not recognized.  Please check.",
+                      "This charting option is only available for the harmonic and time history excitation solutions.",
+                      "This charting is only available for the harmonic and time history excitation solutions."}, host.Messages)
+    End Sub
+
+    <Theory>
+    <InlineData("Static")>
+    <InlineData("Modal")>
+    <InlineData("Harmonic Response")>
+    <InlineData("Transient Response")>
+    Public Sub ShowReportsZeroLengthElementAndTurnsScreenUpdatingBackOn(caption As String)
+        Dim host = TwoMemberFrame(caption)
+        host.Fill("C39", 0, 100)
+        host.Press("Show", Answer.Reply("OK"))
+        Assert.Equal("element length must be > 0", host.Messages.Last())
+        Assert.True(host.App.ScreenUpdating)
     End Sub
 
     <Fact>
