@@ -998,9 +998,9 @@ Partial Public Class AddinModule
         Exit Sub
 
 
-' Errors raised outside the chart formatting land here. These include an unreadable cell value
-' and the CInt overflow from a zero or blank time step. This path exits without passing label
-' 100, so it turns screen updating back on itself.
+' Errors raised before the first chart section, or while a chart's points are read, land here.
+' These include an unreadable cell value and the CInt overflow from a zero or blank time step.
+' This path exits without passing label 100, so it turns screen updating back on itself.
 VariableError:
         ExcelApp.ScreenUpdating = True
         FrameCharts2Form.Dispose()
