@@ -16,7 +16,6 @@ Partial Public Class AddinModule
     End Property
 
 #Region " Add-in Express automatic code "
-#Region " Add-in Express automatic code "
     ''' <summary>
     ''' SupportedApps is Excel only, so the host is cast straight to the Excel application.
     ''' </summary>
@@ -381,7 +380,6 @@ Partial Public Class AddinModule
     Public Overrides Sub UninstallControls()
         MyBase.UninstallControls()
     End Sub
-#End Region
 #End Region
 
     ''' <summary>
