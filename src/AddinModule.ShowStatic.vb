@@ -10,7 +10,7 @@ Partial Public Class AddinModule
 
         Dim ChartHeight, ChartWidth As Integer
         Dim xxx, xxxx, xxxZ, xxxxZ As Double
-        Dim Ix() As Double
+        Dim Area() As Double
         Dim WWave, Zave, Mave As Double
         Dim xAxis, yAxis As Excel.Axis
         Dim tt As Integer
@@ -223,7 +223,7 @@ Partial Public Class AddinModule
 
         'dimension arrays
         ReDim ii(nMem), jj(nMem), A1(nMem), A2(nMem), A3(nMem), CI(nMem), CJ(nMem), mtj(nMem), KK(nMem), w1(nMem), _
-        Ix(nMem), ql(nMem), qa(nMem), CS1(nMem), CS2(nMem), E(nMem), w2(nMem)
+        Area(nMem), ql(nMem), qa(nMem), CS1(nMem), CS2(nMem), E(nMem), w2(nMem)
 
         'Get node coordinates and member data from spreadsheet
         t = 0
@@ -283,14 +283,14 @@ Partial Public Class AddinModule
             ' = 30,000,000 * 2 = 60,000,000.
             w1(i) = E(i) * w2(i)
 
-            Ix(i) = rng.Cells(5 + i, 9).Value
+            Area(i) = rng.Cells(5 + i, 9).Value
             If i > 1 Then
-                If Ix(i) = 0.0# Then Ix(i) = Ix(i - 1)
+                If Area(i) = 0.0# Then Area(i) = Area(i - 1)
             End If
 
             ql(i) = rng.Cells(5 + i, 10).Value
 
-            qa(i) = Ix(i) * ql(i)
+            qa(i) = Area(i) * ql(i)
         Next
 
         'find member stiffness range
