@@ -20,7 +20,7 @@ Partial Public Class AddinModule
         Dim Dx1, Dx2 As Double
         Dim qa(), ql(), ZZZZZZ(), jxj(), ZZZZZ(), w1(), w2(), E() As Double
         Dim ii(), jj() As Integer
-        Dim CJ(), KK() As Double
+        Dim Wex(), Wey() As Double
         Dim i, j As Integer
         Dim chartLeft As Double
         Dim A1(), A2(), A3() As Double
@@ -37,7 +37,7 @@ Partial Public Class AddinModule
         Dim rng As Excel.Range
         Dim ZR1(), CS2() As Double
         Dim ShtName As String
-        Dim CI(), mtj() As Double
+        Dim Wsx(), Wsy() As Double
         Dim MSGStyle As MsgBoxStyle
         Dim MyMsgTitle As String
         Dim ZZZ(), ZZZZ() As Double
@@ -222,7 +222,7 @@ Partial Public Class AddinModule
         nMem = t
 
         'dimension arrays
-        ReDim ii(nMem), jj(nMem), A1(nMem), A2(nMem), A3(nMem), CI(nMem), CJ(nMem), mtj(nMem), KK(nMem), w1(nMem), _
+        ReDim ii(nMem), jj(nMem), A1(nMem), A2(nMem), A3(nMem), Wsx(nMem), Wex(nMem), Wsy(nMem), Wey(nMem), w1(nMem), _
         Area(nMem), ql(nMem), qa(nMem), CS1(nMem), CS2(nMem), E(nMem), w2(nMem)
 
         'Get node coordinates and member data from spreadsheet
@@ -635,34 +635,34 @@ Partial Public Class AddinModule
         fact3 = 0.0#
         For i = 1 To nMem Step 1
             If IsNothing(rng.Cells(5 + i, 13).Value) = True Then
-                CI(i) = 0.0#
+                Wsx(i) = 0.0#
             Else
-                CI(i) = rng.Cells(5 + i, 13).Value
+                Wsx(i) = rng.Cells(5 + i, 13).Value
             End If
             If IsNothing(rng.Cells(5 + i, 14).Value) = True Then
-                CJ(i) = 0.0#
+                Wex(i) = 0.0#
             Else
-                CJ(i) = rng.Cells(5 + i, 14).Value
+                Wex(i) = rng.Cells(5 + i, 14).Value
             End If
-            If Math.Abs(CI(i)) > fact3 Then fact3 = Math.Abs(CI(i))
-            If Math.Abs(CJ(i)) > fact3 Then fact3 = Math.Abs(CJ(i))
+            If Math.Abs(Wsx(i)) > fact3 Then fact3 = Math.Abs(Wsx(i))
+            If Math.Abs(Wex(i)) > fact3 Then fact3 = Math.Abs(Wex(i))
         Next
 
         fact4 = 0.0#
         For i = 1 To nMem Step 1
             If IsNothing(rng.Cells(5 + i, 15).Value) = True Then
-                mtj(i) = 0.0#
+                Wsy(i) = 0.0#
             Else
-                mtj(i) = rng.Cells(5 + i, 15).Value
+                Wsy(i) = rng.Cells(5 + i, 15).Value
             End If
             If IsNothing(rng.Cells(5 + i, 16).Value) = True Then
-                KK(i) = 0.0#
+                Wey(i) = 0.0#
             Else
-                KK(i) = rng.Cells(5 + i, 16).Value
+                Wey(i) = rng.Cells(5 + i, 16).Value
             End If
 
-            If Math.Abs(mtj(i)) > fact4 Then fact4 = Math.Abs(mtj(i))
-            If Math.Abs(KK(i)) > fact4 Then fact4 = Math.Abs(KK(i))
+            If Math.Abs(Wsy(i)) > fact4 Then fact4 = Math.Abs(Wsy(i))
+            If Math.Abs(Wey(i)) > fact4 Then fact4 = Math.Abs(Wey(i))
         Next
 
         ' temp2 is the largest absolute value among all four member-end load columns (M to P of
@@ -680,21 +680,21 @@ Partial Public Class AddinModule
             ' A member is drawn when either end value is nonzero. An end whose value is zero gets
             ' a zero-length arrow, while the two intermediate arrows still step toward the other
             ' end's size.
-            If Not CI(i) = 0.0# Or Not CJ(i) = 0.0# Then
+            If Not Wsx(i) = 0.0# Or Not Wex(i) = 0.0# Then
                 nCi = nCi + 1
-                If CI(i) > 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(CI(i) / temp2)
+                If Wsx(i) > 0.0# Then
+                    xxx = 0.1 * WWi * Math.Abs(Wsx(i) / temp2)
                 End If
-                If CI(i) <= 0.0# Then
-                    xxx = -0.1 * WWi * Math.Abs(CI(i) / temp2)
+                If Wsx(i) <= 0.0# Then
+                    xxx = -0.1 * WWi * Math.Abs(Wsx(i) / temp2)
                 End If
                 xxxx = 0.25 * xxx
 
-                If CJ(i) > 0.0# Then
-                    xxxZ = 0.1 * WWi * Math.Abs(CJ(i) / temp2)
+                If Wex(i) > 0.0# Then
+                    xxxZ = 0.1 * WWi * Math.Abs(Wex(i) / temp2)
                 End If
-                If CJ(i) <= 0.0# Then
-                    xxxZ = -0.1 * WWi * Math.Abs(CJ(i) / temp2)
+                If Wex(i) <= 0.0# Then
+                    xxxZ = -0.1 * WWi * Math.Abs(Wex(i) / temp2)
                 End If
                 xxxxZ = 0.25 * xxxZ
                 ' line #1
@@ -774,23 +774,23 @@ Partial Public Class AddinModule
 
         nCj = 0
         For i = 1 To nMem Step 1
-            If Not mtj(i) = 0.0# Or Not KK(i) = 0.0# Then
+            If Not Wsy(i) = 0.0# Or Not Wey(i) = 0.0# Then
                 nCj = nCj + 1
                 ' This block draws vertical arrows with the same sign rule as Py. Negative values
                 ' point down and positive values point up.
-                If mtj(i) < 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(mtj(i) / temp2)
+                If Wsy(i) < 0.0# Then
+                    xxx = 0.1 * WWi * Math.Abs(Wsy(i) / temp2)
                 End If
-                If mtj(i) >= 0.0# Then
-                    xxx = -0.1 * WWi * Math.Abs(mtj(i) / temp2)
+                If Wsy(i) >= 0.0# Then
+                    xxx = -0.1 * WWi * Math.Abs(Wsy(i) / temp2)
                 End If
                 xxxx = 0.25 * xxx
 
-                If KK(i) < 0.0# Then
-                    xxxZ = 0.1 * WWi * Math.Abs(KK(i) / temp2)
+                If Wey(i) < 0.0# Then
+                    xxxZ = 0.1 * WWi * Math.Abs(Wey(i) / temp2)
                 End If
-                If KK(i) >= 0.0# Then
-                    xxxZ = -0.1 * WWi * Math.Abs(KK(i) / temp2)
+                If Wey(i) >= 0.0# Then
+                    xxxZ = -0.1 * WWi * Math.Abs(Wey(i) / temp2)
                 End If
                 xxxxZ = 0.25 * xxxZ
                 ' line #1
