@@ -24,8 +24,8 @@ Partial Public Class AddinModule
         Dim i, j As Integer
         Dim chartLeft As Double
         Dim A1(), A2(), A3() As Double
-        Dim temp1, fact, fact1, fact2, bigdiag, Zmax, WWi, Mmax, temp2, fact3, fact4 As Double
-        Dim Sxmx, Symx, smalldiag, Zmin, Mmin, Sxmn, Symn As Double
+        Dim temp1, fact, fact1, fact2, w1max, Zmax, WWi, Mmax, temp2, fact3, fact4 As Double
+        Dim Sxmx, Symx, w1min, Zmin, Mmin, Sxmn, Symn As Double
         Dim mj() As Double
         Dim MyMsg As String
         Dim chartObjs As Excel.ChartObjects
@@ -294,13 +294,13 @@ Partial Public Class AddinModule
         Next
 
         'find member stiffness range
-        bigdiag = w1(1)
-        smalldiag = w1(1)
+        w1max = w1(1)
+        w1min = w1(1)
         WWave = 0.0#
 
         For i = 1 To nMem Step 1
-            If bigdiag < w1(i) Then bigdiag = w1(i)
-            If smalldiag > w1(i) Then smalldiag = w1(i)
+            If w1max < w1(i) Then w1max = w1(i)
+            If w1min > w1(i) Then w1min = w1(i)
             WWave = WWave + w1(i)
         Next
         WWave = WWave / nMem
@@ -483,9 +483,9 @@ Partial Public Class AddinModule
             ' halfway from the mean to the largest are drawn thick, and the rest medium. Example
             ' with column H values 1, 2 and 10: the mean is 4.33, so the splits fall at 2.67 and
             ' 7.17. That gives weights 1, 1 and 5.
-            If w1(i) < (WWave + smalldiag) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 1.0F
-            If w1(i) >= (WWave + smalldiag) / 2.0# And w1(i) <= (WWave + bigdiag) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 3.0F
-            If w1(i) > (WWave + bigdiag) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 5.0F
+            If w1(i) < (WWave + w1min) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 1.0F
+            If w1(i) >= (WWave + w1min) / 2.0# And w1(i) <= (WWave + w1max) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 3.0F
+            If w1(i) > (WWave + w1max) / 2.0# Then ch.SeriesCollection(i).Format.Line.Weight = 5.0F
             ch.SeriesCollection(i).Border.Color = RGB(0, 0, 0)
 
             ch.SeriesCollection(i).ApplyDataLabels(AutoText:=True, LegendKey:=False, ShowSeriesName:=False, _
