@@ -18,7 +18,7 @@ Partial Public Class AddinModule
         Dim Px(), Py(), co(), CS1() As Double
         Dim t, nPx, nPy, nDl, nKr, nKx, nKy, nMo, nHi, nHj, nRr, nWt, nCi, nCj, nRx, nRy As Integer
         Dim Dx1, Dx2 As Double
-        Dim qa(), ql(), ZZZZZZ(), jxj(), ZZZZZ(), w1(), w2(), E() As Double
+        Dim qa(), ql(), ThetaXY(), DelX(), DelY(), w1(), w2(), E() As Double
         Dim ii(), jj() As Integer
         Dim Wex(), Wey() As Double
         Dim i, j As Integer
@@ -40,7 +40,7 @@ Partial Public Class AddinModule
         Dim Wsx(), Wsy() As Double
         Dim MSGStyle As MsgBoxStyle
         Dim MyMsgTitle As String
-        Dim ZZZ(), ZZZZ() As Double
+        Dim Kx(), Ky() As Double
         Dim curvex(), curvey() As Double
         Dim ws As Excel.Worksheet = ExcelApp.ActiveSheet
 
@@ -206,7 +206,7 @@ Partial Public Class AddinModule
         zz = t
 
         'dimension arrays
-        ReDim xx(zz), yy(zz), Px(zz), Py(zz), ZZZ(zz), ZZZZ(zz), ZR1(zz), mj(zz), jxj(zz), ZZZZZ(zz), ZZZZZZ(zz), co(zz)
+        ReDim xx(zz), yy(zz), Px(zz), Py(zz), Kx(zz), Ky(zz), ZR1(zz), mj(zz), DelX(zz), DelY(zz), ThetaXY(zz), co(zz)
 
         'find number of members
         t = 0
@@ -875,33 +875,33 @@ Partial Public Class AddinModule
         ' the mean. A negative rate ends the run at label 100.
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 11).Value) = True Then
-                ZZZ(i) = 0.0#
+                Kx(i) = 0.0#
             Else
-                ZZZ(i) = rng.Cells(36 + i, 11).Value
-                If ZZZ(i) < 0.0# Then
+                Kx(i) = rng.Cells(36 + i, 11).Value
+                If Kx(i) < 0.0# Then
                     MsgBox("spring rate values must be >=0", MsgBoxStyle.OkOnly)
                     GoTo 100
                 End If
                 t = t + 1
-                If Zmax < ZZZ(i) Then Zmax = ZZZ(i)
-                If Zmin > ZZZ(i) Then Zmin = ZZZ(i)
-                Zave = (Zave * (t - 1) + ZZZ(i)) / t
+                If Zmax < Kx(i) Then Zmax = Kx(i)
+                If Zmin > Kx(i) Then Zmin = Kx(i)
+                Zave = (Zave * (t - 1) + Kx(i)) / t
             End If
         Next
 
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 12).Value) = True Then
-                ZZZZ(i) = 0.0#
+                Ky(i) = 0.0#
             Else
-                ZZZZ(i) = rng.Cells(36 + i, 12).Value
-                If ZZZZ(i) < 0.0# Then
+                Ky(i) = rng.Cells(36 + i, 12).Value
+                If Ky(i) < 0.0# Then
                     MsgBox("spring rate values must be >=0", MsgBoxStyle.OkOnly)
                     GoTo 100
                 End If
                 t = t + 1
-                If Zmax < ZZZZ(i) Then Zmax = ZZZZ(i)
-                If Zmin > ZZZZ(i) Then Zmin = ZZZZ(i)
-                Zave = (Zave * (t - 1) + ZZZZ(i)) / t
+                If Zmax < Ky(i) Then Zmax = Ky(i)
+                If Zmin > Ky(i) Then Zmin = Ky(i)
+                Zave = (Zave * (t - 1) + Ky(i)) / t
             End If
         Next
 
@@ -909,7 +909,7 @@ Partial Public Class AddinModule
 
         nKx = 0
         For i = 1 To zz Step 1
-            If Not ZZZ(i) = 0.0# Then
+            If Not Kx(i) = 0.0# Then
                 nKx = nKx + 1
                 xxx = 0.1 * WWi / 6.0#
                 ' The spring zigzag is 6 * xxx = 0.1 * WWi long. It points away from the centre of
@@ -960,9 +960,9 @@ Partial Public Class AddinModule
                 ch.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
                 ' Example with rates 100 and 300: the mean is 200 and the splits are 150 and 250.
                 ' The first spring is drawn thin and the second thick.
-                If ZZZ(i) < (Zave + Zmin) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 1.0F
-                If ZZZ(i) >= (Zave + Zmin) / 2.0# And ZZZ(i) <= (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 2.0F
-                If ZZZ(i) > (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 3.0#
+                If Kx(i) < (Zave + Zmin) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 1.0F
+                If Kx(i) >= (Zave + Zmin) / 2.0# And Kx(i) <= (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 2.0F
+                If Kx(i) > (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 3.0#
                 ch.SeriesCollection(nKx + nCj + nCi + nPy + nPx + nMem).Border.Color = RGB(0, 255, 127)
             End If
         Next
@@ -971,7 +971,7 @@ Partial Public Class AddinModule
 
         nKy = 0
         For i = 1 To zz Step 1
-            If Not ZZZZ(i) = 0.0# Then
+            If Not Ky(i) = 0.0# Then
                 nKy = nKy + 1
                 xxx = 0.1 * WWi / 6.0#
                 ' Vertical springs point up for nodes in the upper half of the y extent and down
@@ -1025,9 +1025,9 @@ Partial Public Class AddinModule
 
                 ch.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
-                If ZZZZ(i) < (Zave + Zmin) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 1.0F
-                If ZZZZ(i) >= (Zave + Zmin) / 2.0# And ZZZZ(i) <= (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 2.0F
-                If ZZZZ(i) > (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 3.0F
+                If Ky(i) < (Zave + Zmin) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 1.0F
+                If Ky(i) >= (Zave + Zmin) / 2.0# And Ky(i) <= (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 2.0F
+                If Ky(i) > (Zave + Zmax) / 2.0# Then ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Format.Line.Weight = 3.0F
                 ch.SeriesCollection(nKy + nKx + nCj + nCi + nPy + nPx + nMem).Border.Color = RGB(0, 255, 127)
             End If
         Next
@@ -1203,9 +1203,9 @@ Partial Public Class AddinModule
         ' including 0, draws a support. A cell holding exactly that number is treated as empty.
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 5).Value) = True Then
-                jxj(i) = -0.0123456789
+                DelX(i) = -0.0123456789
             Else
-                jxj(i) = rng.Cells(36 + i, 5).Value
+                DelX(i) = rng.Cells(36 + i, 5).Value
             End If
         Next
 
@@ -1213,14 +1213,14 @@ Partial Public Class AddinModule
 
         nRx = 0
         For i = 1 To zz Step 1
-            If Not jxj(i) = -0.0123456789 Then
+            If Not DelX(i) = -0.0123456789 Then
                 nRx = nRx + 1
                 xxx = 0.25 * WWi / 6.0#
                 ' The sign of the support value shifts the symbol half a size to one side of the
                 ' node. A value of 0 centres it.
-                If jxj(i) = 0.0# Then xxxx = 0.0#
-                If jxj(i) < 0.0# Then xxxx = -0.5 * xxx
-                If jxj(i) > 0.0# Then xxxx = 0.5 * xxx
+                If DelX(i) = 0.0# Then xxxx = 0.0#
+                If DelX(i) < 0.0# Then xxxx = -0.5 * xxx
+                If DelX(i) > 0.0# Then xxxx = 0.5 * xxx
                 curvey(0) = yy(i) + xxx
                 curvey(1) = yy(i) - xxx
                 curvey(2) = yy(i)
@@ -1245,9 +1245,9 @@ Partial Public Class AddinModule
 
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 6).Value) = True Then
-                ZZZZZ(i) = -0.0123456789
+                DelY(i) = -0.0123456789
             Else
-                ZZZZZ(i) = rng.Cells(36 + i, 6).Value
+                DelY(i) = rng.Cells(36 + i, 6).Value
             End If
         Next
 
@@ -1255,12 +1255,12 @@ Partial Public Class AddinModule
 
         nRy = 0
         For i = 1 To zz Step 1
-            If Not ZZZZZ(i) = -0.0123456789 Then
+            If Not DelY(i) = -0.0123456789 Then
                 nRy = nRy + 1
                 xxx = 0.25 * WWi / 6.0#
-                If ZZZZZ(i) = 0.0# Then xxxx = 0.0#
-                If ZZZZZ(i) < 0.0# Then xxxx = -0.5 * xxx
-                If ZZZZZ(i) > 0.0# Then xxxx = 0.5 * xxx
+                If DelY(i) = 0.0# Then xxxx = 0.0#
+                If DelY(i) < 0.0# Then xxxx = -0.5 * xxx
+                If DelY(i) > 0.0# Then xxxx = 0.5 * xxx
                 curvey(0) = yy(i) + xxxx
                 curvey(1) = yy(i) + xxxx
                 curvey(2) = yy(i) + xxxx
@@ -1285,9 +1285,9 @@ Partial Public Class AddinModule
 
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 7).Value) = True Then
-                ZZZZZZ(i) = -0.0123456789
+                ThetaXY(i) = -0.0123456789
             Else
-                ZZZZZZ(i) = rng.Cells(36 + i, 7).Value
+                ThetaXY(i) = rng.Cells(36 + i, 7).Value
             End If
         Next
 
@@ -1295,12 +1295,12 @@ Partial Public Class AddinModule
 
         nRr = 0
         For i = 1 To zz Step 1
-            If Not ZZZZZZ(i) = -0.0123456789 Then
+            If Not ThetaXY(i) = -0.0123456789 Then
                 nRr = nRr + 1
                 xxx = 0.25 * WWi / 6.0#
-                If ZZZZZZ(i) = 0.0# Then xxxx = 0.0#
-                If ZZZZZZ(i) < 0.0# Then xxxx = -0.5 * xxx
-                If ZZZZZZ(i) > 0.0# Then xxxx = 0.5 * xxx
+                If ThetaXY(i) = 0.0# Then xxxx = 0.0#
+                If ThetaXY(i) < 0.0# Then xxxx = -0.5 * xxx
+                If ThetaXY(i) > 0.0# Then xxxx = 0.5 * xxx
                 ' The rotation restraint is a red bar through the node. Its slope follows the sign
                 ' of the column G value, and 0 draws it flat.
                 curvey(0) = yy(i) - xxxx
