@@ -24,7 +24,7 @@ Partial Public Class AddinModule
         Dim i, j As Integer
         Dim chartLeft As Double
         Dim A1(), A2(), A3() As Double
-        Dim temp1, fact, fact1, fact2, w1max, Zmax, WWi, Mmax, temp2, fact3, fact4 As Double
+        Dim Pmax, fact, fact1, fact2, w1max, Zmax, WWi, Mmax, Wmax, fact3, fact4 As Double
         Dim Sxmx, Symx, w1min, Zmin, Mmin, Sxmn, Symn As Double
         Dim mj() As Double
         Dim MyMsg As String
@@ -547,13 +547,13 @@ Partial Public Class AddinModule
             If Math.Abs(Py(i)) > fact1 Then fact1 = Math.Abs(Py(i))
         Next
 
-        ' temp1 is the largest absolute nodal load in either direction, so the biggest load arrow
-        ' is 10% of WWi long. temp1 is 0 only when every load is 0, and then no arrow is drawn, so
+        ' Pmax is the largest absolute nodal load in either direction, so the biggest load arrow
+        ' is 10% of WWi long. Pmax is 0 only when every load is 0, and then no arrow is drawn, so
         ' it is never used as a divisor.
         If fact < fact1 Then
-            temp1 = fact1
+            Pmax = fact1
         Else
-            temp1 = fact
+            Pmax = fact
         End If
 
         t = 0
@@ -564,15 +564,15 @@ Partial Public Class AddinModule
         For i = 1 To zz Step 1
             If Not Px(i) = 0.0# Then
                 nPx = nPx + 1
-                ' Arrow length is 0.1 * WWi * |P| / temp1 and the head is a quarter of that.
-                ' Example: WWi = 20, Px = 5 and temp1 = 10 give a 1-unit shaft ending at the node
+                ' Arrow length is 0.1 * WWi * |P| / Pmax and the head is a quarter of that.
+                ' Example: WWi = 20, Px = 5 and Pmax = 10 give a 1-unit shaft ending at the node
                 ' with a 0.25 head. A negative Px flips the shaft so it starts on the right of the
                 ' node.
                 If Px(i) > 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(Px(i) / temp1)
+                    xxx = 0.1 * WWi * Math.Abs(Px(i) / Pmax)
                     xxxZ = 0.25 * xxx
                 Else
-                    xxx = -0.1 * WWi * Math.Abs(Px(i) / temp1)
+                    xxx = -0.1 * WWi * Math.Abs(Px(i) / Pmax)
                     xxxZ = 0.25 * xxx
                 End If
                 curvey(0) = yy(i)
@@ -607,10 +607,10 @@ Partial Public Class AddinModule
                 ' A negative Py gives a positive length, so the tail sits above the node and the
                 ' arrow points down. A positive Py draws it from below, pointing up.
                 If Py(i) < 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(Py(i) / temp1)
+                    xxx = 0.1 * WWi * Math.Abs(Py(i) / Pmax)
                     xxxZ = 0.25 * xxx
                 Else
-                    xxx = -0.1 * WWi * Math.Abs(Py(i) / temp1)
+                    xxx = -0.1 * WWi * Math.Abs(Py(i) / Pmax)
                     xxxZ = 0.25 * xxx
                 End If
                 curvey(0) = yy(i) + xxx
@@ -665,12 +665,12 @@ Partial Public Class AddinModule
             If Math.Abs(Wey(i)) > fact4 Then fact4 = Math.Abs(Wey(i))
         Next
 
-        ' temp2 is the largest absolute value among all four member-end load columns (M to P of
+        ' Wmax is the largest absolute value among all four member-end load columns (M to P of
         ' the member table). All member-end arrows share this scale.
         If fact3 > fact4 Then
-            temp2 = fact3
+            Wmax = fact3
         Else
-            temp2 = fact4
+            Wmax = fact4
         End If
 
         ReDim curvex(23), curvey(23)
@@ -683,18 +683,18 @@ Partial Public Class AddinModule
             If Not Wsx(i) = 0.0# Or Not Wex(i) = 0.0# Then
                 nCi = nCi + 1
                 If Wsx(i) > 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(Wsx(i) / temp2)
+                    xxx = 0.1 * WWi * Math.Abs(Wsx(i) / Wmax)
                 End If
                 If Wsx(i) <= 0.0# Then
-                    xxx = -0.1 * WWi * Math.Abs(Wsx(i) / temp2)
+                    xxx = -0.1 * WWi * Math.Abs(Wsx(i) / Wmax)
                 End If
                 xxxx = 0.25 * xxx
 
                 If Wex(i) > 0.0# Then
-                    xxxZ = 0.1 * WWi * Math.Abs(Wex(i) / temp2)
+                    xxxZ = 0.1 * WWi * Math.Abs(Wex(i) / Wmax)
                 End If
                 If Wex(i) <= 0.0# Then
-                    xxxZ = -0.1 * WWi * Math.Abs(Wex(i) / temp2)
+                    xxxZ = -0.1 * WWi * Math.Abs(Wex(i) / Wmax)
                 End If
                 xxxxZ = 0.25 * xxxZ
                 ' line #1
@@ -779,18 +779,18 @@ Partial Public Class AddinModule
                 ' This block draws vertical arrows with the same sign rule as Py. Negative values
                 ' point down and positive values point up.
                 If Wsy(i) < 0.0# Then
-                    xxx = 0.1 * WWi * Math.Abs(Wsy(i) / temp2)
+                    xxx = 0.1 * WWi * Math.Abs(Wsy(i) / Wmax)
                 End If
                 If Wsy(i) >= 0.0# Then
-                    xxx = -0.1 * WWi * Math.Abs(Wsy(i) / temp2)
+                    xxx = -0.1 * WWi * Math.Abs(Wsy(i) / Wmax)
                 End If
                 xxxx = 0.25 * xxx
 
                 If Wey(i) < 0.0# Then
-                    xxxZ = 0.1 * WWi * Math.Abs(Wey(i) / temp2)
+                    xxxZ = 0.1 * WWi * Math.Abs(Wey(i) / Wmax)
                 End If
                 If Wey(i) >= 0.0# Then
-                    xxxZ = -0.1 * WWi * Math.Abs(Wey(i) / temp2)
+                    xxxZ = -0.1 * WWi * Math.Abs(Wey(i) / Wmax)
                 End If
                 xxxxZ = 0.25 * xxxZ
                 ' line #1
