@@ -24,7 +24,7 @@ Partial Public Class AddinModule
         Dim i, j As Integer
         Dim chartLeft As Double
         Dim A1(), A2(), A3() As Double
-        Dim Pmax, fact, fact1, fact2, w1max, Zmax, WWi, Mmax, Wmax, fact3, fact4 As Double
+        Dim Pmax, Pxmax, Pymax, fact2, w1max, Zmax, WWi, Mmax, Wmax, Wxmax, Wymax As Double
         Dim Sxmx, Symx, w1min, Zmin, Mmin, Sxmn, Symn As Double
         Dim mj() As Double
         Dim MyMsg As String
@@ -526,7 +526,7 @@ Partial Public Class AddinModule
 
         Next
 
-        fact = 0.0#
+        Pxmax = 0.0#
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 8).Value) = True Then
                 Px(i) = 0.0#
@@ -534,9 +534,9 @@ Partial Public Class AddinModule
                 Px(i) = rng.Cells(36 + i, 8).Value
             End If
 
-            If Math.Abs(Px(i)) > fact Then fact = Math.Abs(Px(i))
+            If Math.Abs(Px(i)) > Pxmax Then Pxmax = Math.Abs(Px(i))
         Next
-        fact1 = 0.0#
+        Pymax = 0.0#
         For i = 1 To zz Step 1
             If IsNothing(rng.Cells(36 + i, 9).Value) = True Then
                 Py(i) = 0.0#
@@ -544,16 +544,16 @@ Partial Public Class AddinModule
                 Py(i) = rng.Cells(36 + i, 9).Value
             End If
 
-            If Math.Abs(Py(i)) > fact1 Then fact1 = Math.Abs(Py(i))
+            If Math.Abs(Py(i)) > Pymax Then Pymax = Math.Abs(Py(i))
         Next
 
         ' Pmax is the largest absolute nodal load in either direction, so the biggest load arrow
         ' is 10% of WWi long. Pmax is 0 only when every load is 0, and then no arrow is drawn, so
         ' it is never used as a divisor.
-        If fact < fact1 Then
-            Pmax = fact1
+        If Pxmax < Pymax Then
+            Pmax = Pymax
         Else
-            Pmax = fact
+            Pmax = Pxmax
         End If
 
         t = 0
@@ -632,7 +632,7 @@ Partial Public Class AddinModule
             End If
         Next
 
-        fact3 = 0.0#
+        Wxmax = 0.0#
         For i = 1 To nMem Step 1
             If IsNothing(rng.Cells(5 + i, 13).Value) = True Then
                 Wsx(i) = 0.0#
@@ -644,11 +644,11 @@ Partial Public Class AddinModule
             Else
                 Wex(i) = rng.Cells(5 + i, 14).Value
             End If
-            If Math.Abs(Wsx(i)) > fact3 Then fact3 = Math.Abs(Wsx(i))
-            If Math.Abs(Wex(i)) > fact3 Then fact3 = Math.Abs(Wex(i))
+            If Math.Abs(Wsx(i)) > Wxmax Then Wxmax = Math.Abs(Wsx(i))
+            If Math.Abs(Wex(i)) > Wxmax Then Wxmax = Math.Abs(Wex(i))
         Next
 
-        fact4 = 0.0#
+        Wymax = 0.0#
         For i = 1 To nMem Step 1
             If IsNothing(rng.Cells(5 + i, 15).Value) = True Then
                 Wsy(i) = 0.0#
@@ -661,16 +661,16 @@ Partial Public Class AddinModule
                 Wey(i) = rng.Cells(5 + i, 16).Value
             End If
 
-            If Math.Abs(Wsy(i)) > fact4 Then fact4 = Math.Abs(Wsy(i))
-            If Math.Abs(Wey(i)) > fact4 Then fact4 = Math.Abs(Wey(i))
+            If Math.Abs(Wsy(i)) > Wymax Then Wymax = Math.Abs(Wsy(i))
+            If Math.Abs(Wey(i)) > Wymax Then Wymax = Math.Abs(Wey(i))
         Next
 
         ' Wmax is the largest absolute value among all four member-end load columns (M to P of
         ' the member table). All member-end arrows share this scale.
-        If fact3 > fact4 Then
-            Wmax = fact3
+        If Wxmax > Wymax Then
+            Wmax = Wxmax
         Else
-            Wmax = fact4
+            Wmax = Wymax
         End If
 
         ReDim curvex(23), curvey(23)
