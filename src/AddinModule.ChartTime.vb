@@ -16,7 +16,7 @@ Partial Public Class AddinModule
     ''' </summary>
     Sub ShowFrameCharts2DialogBox()
         Dim x, y As Double
-        Dim FirstHarmonic As Integer
+        Dim PointRow As Integer
         Dim LowestFrequency As Object
         Dim ii, kk, nn, ss, j, lll, tt, ll As Integer
         Dim q, qq, gg As Integer
@@ -117,19 +117,19 @@ Partial Public Class AddinModule
 
         ' This searches only the first block of 11 * q rows, where columns G and H hold the X and
         ' Y coordinates offered in the dialog. The first row whose pair equals the selected
-        ' ComboBox2 and ComboBox3 items sets FirstHarmonic. If no row matches, FirstHarmonic stays
+        ' ComboBox2 and ComboBox3 items sets PointRow. If no row matches, PointRow stays
         ' 0 and no chart is drawn.
         For kk = 1 To 11 * q
             If FrameCharts2Form.ComboBox2.SelectedItem = Rng1.Cells(77 + kk, 7).Value Then
                 If FrameCharts2Form.ComboBox3.SelectedItem = Rng1.Cells(77 + kk, 8).Value Then
-                    FirstHarmonic = 77 + kk
+                    PointRow = 77 + kk
                     Exit For
                 End If
 
             End If
 
         Next
-        If FirstHarmonic = 0 Then GoTo 100
+        If PointRow = 0 Then GoTo 100
 
 
         ' All charts share a size of 400 by 200 points. ChannelWidth also sets how far the view is
@@ -192,10 +192,10 @@ Partial Public Class AddinModule
 
                 ' ss = j * gg, so the X value is the elapsed time of that sample.
                 DeterPointA(j) = ss * y
-                ' Block j of the result table starts at row FirstHarmonic + j * 11 * q. For
-                ' example, q = 4, FirstHarmonic = 80 and j = 2 read row 168. That block is plotted
+                ' Block j of the result table starts at row PointRow + j * 11 * q. For
+                ' example, q = 4, PointRow = 80 and j = 2 read row 168. That block is plotted
                 ' at time j * gg * y, so consecutive blocks sit gg steps apart on the time axis.
-                DeterPointB(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 9).Value
+                DeterPointB(j) = Rng1.Cells(PointRow + j * 11 * q, 9).Value
             Next
             On Error Resume Next
 
@@ -287,7 +287,7 @@ Partial Public Class AddinModule
 
                 DeterPointAx(j) = ss * y
                 ' This reads column J, the vertical deflection.
-                DeterPointBx(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 10).Value
+                DeterPointBx(j) = Rng1.Cells(PointRow + j * 11 * q, 10).Value
             Next
             On Error Resume Next
 
@@ -373,7 +373,7 @@ Partial Public Class AddinModule
                 DeterPointAy(j) = ss * y
                 ' Total deflection is the vector length of the X (column I) and Y (column J)
                 ' deflections. For example, 3 and 4 give 5.
-                DeterPointBy(j) = (Rng1.Cells(FirstHarmonic + j * 11 * q, 9).Value ^ 2 + Rng1.Cells(FirstHarmonic + j * 11 * q, 10).Value ^ 2) ^ 0.5
+                DeterPointBy(j) = (Rng1.Cells(PointRow + j * 11 * q, 9).Value ^ 2 + Rng1.Cells(PointRow + j * 11 * q, 10).Value ^ 2) ^ 0.5
             Next
             On Error Resume Next
 
@@ -458,7 +458,7 @@ Partial Public Class AddinModule
 
                 DeterPointAa(j) = ss * y
                 ' This reads column K.
-                DeterPointBa(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 11).Value
+                DeterPointBa(j) = Rng1.Cells(PointRow + j * 11 * q, 11).Value
             Next
             On Error Resume Next
 
@@ -544,7 +544,7 @@ Partial Public Class AddinModule
 
                 DeterPointAs(j) = ss * y
                 ' This reads column L.
-                DeterPointBs(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 12).Value
+                DeterPointBs(j) = Rng1.Cells(PointRow + j * 11 * q, 12).Value
             Next
             On Error Resume Next
 
@@ -630,7 +630,7 @@ Partial Public Class AddinModule
 
                 DeterPointAax2(j) = ss * y
                 ' This reads column M.
-                DeterPointBax2(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 13).Value
+                DeterPointBax2(j) = Rng1.Cells(PointRow + j * 11 * q, 13).Value
             Next
             On Error Resume Next
 
@@ -714,7 +714,7 @@ Partial Public Class AddinModule
 
                 DeterPointAsx(j) = ss * y
                 ' This reads column N.
-                DeterPointBsx(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 14).Value
+                DeterPointBsx(j) = Rng1.Cells(PointRow + j * 11 * q, 14).Value
             Next
             On Error Resume Next
 
@@ -798,7 +798,7 @@ Partial Public Class AddinModule
 
                 DeterPointAsy(j) = ss * y
                 ' This reads column O.
-                DeterPointBsy(j) = Rng1.Cells(FirstHarmonic + j * 11 * q, 15).Value
+                DeterPointBsy(j) = Rng1.Cells(PointRow + j * 11 * q, 15).Value
             Next
             On Error Resume Next
 
