@@ -20,7 +20,7 @@ Partial Public Class AddinModule
         Dim ChannelHeight As Integer
         Dim ChartTop As Integer
         Dim ChartLeft As Integer
-        Dim Dummy3 As Integer
+        Dim TopOffset As Integer
         Dim Distance() As Double
         Dim Rng1 As Excel.Range
         Dim myAxis As Excel.Axis
@@ -90,7 +90,7 @@ Partial Public Class AddinModule
         ChannelHeight = 200
         ChartTop = 50
         ChartLeft = 0
-        Dummy3 = 0
+        TopOffset = 0
         SumWidth = 0
         For kk = 1 To 14
             SumWidth = SumWidth + Rng1(1, kk).Width
@@ -100,12 +100,12 @@ Partial Public Class AddinModule
             If Boxes(nn).Checked = True Then
 
                 ChartLeft = ChartLeft + 50
-                Dummy3 = Dummy3 + 50
+                TopOffset = TopOffset + 50
 
                 On Error Resume Next
                 ws.ChartObjects(ChartNames(nn)).Delete()
 
-                Dim objChreports As Excel.ChartObject = ws.ChartObjects.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+                Dim objChreports As Excel.ChartObject = ws.ChartObjects.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
                 Dim objChdeter As Excel.Chart = objChreports.Chart
                 objChdeter.Parent.Name = ChartNames(nn)
 

@@ -34,7 +34,7 @@ Partial Public Class AddinModule
         Dim ChannelHeight As Integer
         Dim ChartTop As Integer
         Dim ChartLeft As Integer
-        Dim Dummy3 As Integer
+        Dim TopOffset As Integer
         Dim VerticalPosition1 As Integer
         Dim Rng1 As Excel.Range
         FrameCharts2Form = New FrameCharts2
@@ -138,7 +138,7 @@ Partial Public Class AddinModule
         ChannelHeight = 200
         ChartTop = 50
         ChartLeft = 0
-        Dummy3 = 0
+        TopOffset = 0
         SumWidth = 0
         ' SumWidth is the total width of columns A through N in points, measured on row 1.
         For kk = 1 To 14
@@ -149,7 +149,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             'X-Deflection
 
@@ -163,7 +163,7 @@ Partial Public Class AddinModule
             ' Charts start right of column N, at SumWidth. Each selected result adds 50 to both
             ' offsets, so the charts cascade. The first sits at SumWidth + 50, top 100, the second
             ' at SumWidth + 100, top 150, and so on.
-            Dim objChreports As Excel.ChartObject = xlChts.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChreports As Excel.ChartObject = xlChts.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdeter As Excel.Chart = objChreports.Chart
             With objChdeter
                 ' This name must stay identical to the string in the Delete call above, or reruns
@@ -258,7 +258,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             'Vertical Deflection
 
@@ -266,7 +266,7 @@ Partial Public Class AddinModule
             ws.ChartObjects("Y-Deflection 2D Frame").Delete()
 
             Dim xlChtx As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepox As Excel.ChartObject = xlChtx.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepox As Excel.ChartObject = xlChtx.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdex As Excel.Chart = objChrepox.Chart
             With objChdex
                 .Parent.Name = "Y-Deflection 2D Frame"
@@ -342,7 +342,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
 
             'Total Deflection
@@ -351,7 +351,7 @@ Partial Public Class AddinModule
             ws.ChartObjects("Total Deflection 2D Frame").Delete()
 
             Dim xlChty As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepoy As Excel.ChartObject = xlChty.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepoy As Excel.ChartObject = xlChty.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdey As Excel.Chart = objChrepoy.Chart
             With objChdey
                 .Parent.Name = "Total Deflection 2D Frame"
@@ -428,7 +428,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             'Moment
 
@@ -437,7 +437,7 @@ Partial Public Class AddinModule
 
 
             Dim xlChta As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepoa As Excel.ChartObject = xlChta.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepoa As Excel.ChartObject = xlChta.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdea As Excel.Chart = objChrepoa.Chart
             With objChdea
                 .Parent.Name = "Moment 2D Frame"
@@ -514,7 +514,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             'Shear
 
@@ -523,7 +523,7 @@ Partial Public Class AddinModule
 
 
             Dim xlChta1 As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepoa1 As Excel.ChartObject = xlChta1.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepoa1 As Excel.ChartObject = xlChta1.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdea1 As Excel.Chart = objChrepoa1.Chart
             With objChdea1
                 .Parent.Name = "Shear 2D Frame"
@@ -600,7 +600,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             'Axial Force
 
@@ -609,7 +609,7 @@ Partial Public Class AddinModule
 
 
             Dim xlChtax2 As Excel.ChartObjects = ws.ChartObjects
-            Dim objChreaxix2 As Excel.ChartObject = xlChtax2.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChreaxix2 As Excel.ChartObject = xlChtax2.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objCheraxix2 As Excel.Chart = objChreaxix2.Chart
             With objCheraxix2
                 .Parent.Name = "Axial Force 2D Frame"
@@ -685,7 +685,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             '(+) Side Stress
             On Error Resume Next
@@ -693,7 +693,7 @@ Partial Public Class AddinModule
 
 
             Dim xlChta1x As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepoa1x As Excel.ChartObject = xlChta1x.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepoa1x As Excel.ChartObject = xlChta1x.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdea1x As Excel.Chart = objChrepoa1x.Chart
             With objChdea1x
                 .Parent.Name = "(+) Side Stress 2D Frame"
@@ -769,7 +769,7 @@ Partial Public Class AddinModule
 
 
             ChartLeft = ChartLeft + 50
-            Dummy3 = Dummy3 + 50
+            TopOffset = TopOffset + 50
 
             '(-) Side Stress
             On Error Resume Next
@@ -777,7 +777,7 @@ Partial Public Class AddinModule
 
 
             Dim xlChta1y As Excel.ChartObjects = ws.ChartObjects
-            Dim objChrepoa1y As Excel.ChartObject = xlChta1y.Add(SumWidth + ChartLeft, ChartTop + Dummy3, ChannelWidth, ChannelHeight)
+            Dim objChrepoa1y As Excel.ChartObject = xlChta1y.Add(SumWidth + ChartLeft, ChartTop + TopOffset, ChannelWidth, ChannelHeight)
             Dim objChdea1y As Excel.Chart = objChrepoa1y.Chart
             With objChdea1y
                 .Parent.Name = "(-) Side Stress 2D Frame"
