@@ -17,14 +17,10 @@ Partial Public Class AddinModule
     Sub ShowFrameCharts2DialogBox()
         Dim x, y As Double
         Dim PointRow As Integer
-        Dim LowestFrequency As Object
-        Dim ii, kk, nn, ss, j, lll, tt, ll As Integer
+        Dim ii, kk, ss, j, tt, ll As Integer
         Dim q, qq, gg As Integer
-        Dim n As Integer
-        Dim kkk As Integer
         Dim SumWidth, SumWidth2, SumWidth3 As Double
         Dim SheetName As String
-        Dim Sheet3 As String
         Dim FrameCharts2Form As FrameCharts2
         Dim Msg As String
         Dim Style As MsgBoxStyle
@@ -35,7 +31,6 @@ Partial Public Class AddinModule
         Dim ChartTop As Integer
         Dim ChartLeft As Integer
         Dim TopOffset As Integer
-        Dim VerticalPosition1 As Integer
         Dim Rng1 As Excel.Range
         FrameCharts2Form = New FrameCharts2
 
