@@ -127,7 +127,7 @@ Partial Public Class AddinModule
                     objChdeter.SeriesCollection(jj).Values = DeterPointB
                 Next
                 On Error Resume Next
-                objChdeter.ChartType = 75
+                objChdeter.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
                 For jj = 1 To q
                     objChdeter.SeriesCollection(jj).Format.Line.Weight = 1.5F

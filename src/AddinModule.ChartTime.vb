@@ -199,7 +199,7 @@ Partial Public Class AddinModule
             objChdeter.SeriesCollection(1).Values = DeterPointB
             ' Chart type 75 is xlXYScatterLinesNoMarkers. It plots by the numeric X values, so the
             ' time axis stays proportional to ss * y.
-            objChdeter.ChartType = 75
+            objChdeter.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
 
             objChdeter.SeriesCollection(1).Format.Line.Weight = 1.5F
@@ -289,7 +289,7 @@ Partial Public Class AddinModule
             objChdex.SeriesCollection.NewSeries()
             objChdex.SeriesCollection(1).XValues = DeterPointAx
             objChdex.SeriesCollection(1).Values = DeterPointBx
-            objChdex.ChartType = 75
+            objChdex.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdex.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdex.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -375,7 +375,7 @@ Partial Public Class AddinModule
             objChdey.SeriesCollection.NewSeries()
             objChdey.SeriesCollection(1).XValues = DeterPointAy
             objChdey.SeriesCollection(1).Values = DeterPointBy
-            objChdey.ChartType = 75
+            objChdey.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdey.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdey.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -460,7 +460,7 @@ Partial Public Class AddinModule
             objChdea.SeriesCollection.NewSeries()
             objChdea.SeriesCollection(1).XValues = DeterPointAa
             objChdea.SeriesCollection(1).Values = DeterPointBa
-            objChdea.ChartType = 75
+            objChdea.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdea.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdea.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -546,7 +546,7 @@ Partial Public Class AddinModule
             objChdea1.SeriesCollection.NewSeries()
             objChdea1.SeriesCollection(1).XValues = DeterPointAs
             objChdea1.SeriesCollection(1).Values = DeterPointBs
-            objChdea1.ChartType = 75
+            objChdea1.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdea1.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdea1.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -632,7 +632,7 @@ Partial Public Class AddinModule
             objCheraxix2.SeriesCollection.NewSeries()
             objCheraxix2.SeriesCollection(1).XValues = DeterPointAax2
             objCheraxix2.SeriesCollection(1).Values = DeterPointBax2
-            objCheraxix2.ChartType = 75
+            objCheraxix2.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objCheraxix2.SeriesCollection(1).Format.Line.Weight = 1.5F
             objCheraxix2.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -716,7 +716,7 @@ Partial Public Class AddinModule
             objChdea1x.SeriesCollection.NewSeries()
             objChdea1x.SeriesCollection(1).XValues = DeterPointAsx
             objChdea1x.SeriesCollection(1).Values = DeterPointBsx
-            objChdea1x.ChartType = 75
+            objChdea1x.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdea1x.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdea1x.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
@@ -800,7 +800,7 @@ Partial Public Class AddinModule
             objChdea1y.SeriesCollection.NewSeries()
             objChdea1y.SeriesCollection(1).XValues = DeterPointAsy
             objChdea1y.SeriesCollection(1).Values = DeterPointBsy
-            objChdea1y.ChartType = 75
+            objChdea1y.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
             objChdea1y.SeriesCollection(1).Format.Line.Weight = 1.5F
             objChdea1y.SeriesCollection(1).Border.Color = RGB(0, 0, 0)
