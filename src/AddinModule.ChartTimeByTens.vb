@@ -7,7 +7,7 @@ Partial Public Class AddinModule
     ''' point, and finally selects a cell to the right of the charts.
     ''' </summary>
     Public Sub ShowFrameCharts22DialogBox()
-        Dim IsBeam, StartRow, StepValue As Integer
+        Dim FrameCount, StartRow, StepValue As Integer
         Dim ChartWidth, ChartHeight, StartRightPos, RightPos, StartTopPos, LeftPos, Counter As Integer
         Dim RightPoint, RightPointNew As Double
         Dim FinalColumn, m As Integer
@@ -55,14 +55,14 @@ Partial Public Class AddinModule
         Do Until IsNothing(FrameVar.Cells(6 + y, 3).Value)
             y = y + 1
         Loop
-        IsBeam = y
-        For m = 1 To IsBeam
+        FrameCount = y
+        For m = 1 To FrameCount
             MyDialogBox.ComboBox1.Items.Add(m)
         Next m
 
         ' Each frame contributes eleven points, listed from row 78 with X in column G and Y in
         ' column H. This is the same row order every time-step block repeats.
-        For Column = 1 To 11 * IsBeam
+        For Column = 1 To 11 * FrameCount
             MyDialogBox.ListBox1.Items.Add(FrameVar.Cells(77 + Column, 7).Value)
             MyDialogBox.ListBox2.Items.Add(FrameVar.Cells(77 + Column, 8).Value)
         Next Column
@@ -96,7 +96,7 @@ Partial Public Class AddinModule
 
         ' The first row whose X and Y both equal the chosen values wins when coordinates repeat.
         ' If none match, StartIndex keeps its default of 0 and no chart is drawn.
-        For Column = 1 To 11 * IsBeam
+        For Column = 1 To 11 * FrameCount
             If MyDialogBox.ComboBox2.SelectedItem = FrameVar.Cells(77 + Column, 7).Value Then
                 If MyDialogBox.ComboBox3.SelectedItem = FrameVar.Cells(77 + Column, 8).Value Then
                     StartIndex = 77 + Column
@@ -188,7 +188,7 @@ Partial Public Class AddinModule
 
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 9).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 9).Value)
 
                 ' In the first batch slot 0 repeats point 1, so all eleven entries hold real data
                 ' and the series does not start from a zero point.
@@ -295,7 +295,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column J, with the same block layout as the X-Deflection chart.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 10).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 10).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -386,7 +386,7 @@ Partial Public Class AddinModule
 
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
-                LeftAxis(PointCount) = (((FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 9).Value) ^ 2 + (FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 10).Value) ^ 2) ^ 0.5)
+                LeftAxis(PointCount) = (((FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 9).Value) ^ 2 + (FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 10).Value) ^ 2) ^ 0.5)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -477,7 +477,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column K.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 11).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 11).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -569,7 +569,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column L.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 12).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 12).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -660,7 +660,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column M.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 13).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 13).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -753,7 +753,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column N.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 14).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 14).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
@@ -845,7 +845,7 @@ Partial Public Class AddinModule
                 PointCount = PointCount + 1
                 RightAxis(PointCount) = IndexCount * TimeValueStep
                 ' Column O.
-                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * IsBeam)), 15).Value)
+                LeftAxis(PointCount) = CSng(FrameVar.Cells(StartIndex + (ArrayCount * (11 * FrameCount)), 15).Value)
 
                 If PointCount = 1 And ArrayCount = 0 Then
                     RightAxis(0) = RightAxis(1)
