@@ -7,8 +7,8 @@ Partial Public Class AddinModule
     ''' point, and finally selects a cell to the right of the charts.
     ''' </summary>
     Public Sub ShowFrameCharts22DialogBox()
-        Dim FrameCount, StartRow, StepValue As Integer
-        Dim ChartWidth, ChartHeight, StartRightPos, RightPos, StartTopPos, LeftPos, Counter As Integer
+        Dim FrameCount, ChartTop, StepValue As Integer
+        Dim ChartWidth, ChartHeight, TopOffset, RightPos, StartTopPos, LeftPos, Counter As Integer
         Dim RightPoint, RightPointNew As Double
         Dim FinalColumn, m As Integer
         Dim TimeValueStep As Double
@@ -109,10 +109,10 @@ Partial Public Class AddinModule
         ChartWidth = 400
         ChartHeight = 200
 
-        StartRow = 50
+        ChartTop = 50
 
         LeftPos = 0
-        StartRightPos = 0
+        TopOffset = 0
         RightPoint = 0
 
         ' Sum of the widths of columns A to N, which is the left edge of column O in points. Every
@@ -136,7 +136,7 @@ Partial Public Class AddinModule
             ' down from one another. The first sits at left RightPoint + 50, top 100, and the
             ' second at RightPoint + 100, top 150.
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             ' From here on, errors are skipped instead of jumping to ErrHand, but for the reading
             ' of the points. The Delete fails when no chart of that name exists yet, as on the
             ' first run on a sheet.
@@ -153,7 +153,7 @@ Partial Public Class AddinModule
             ExcelChart1 = ExcelSheet.ChartObjects
             ' ChartObjects.Add takes left, top, width and height in points, measured from the
             ' sheet's top-left corner.
-            ChartObject1 = ExcelChart1.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject1 = ExcelChart1.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart1 = ChartObject1.Chart
             ' This ChartObject name is what the Delete looks up on the next run, so it must match
             ' that string exactly.
@@ -260,7 +260,7 @@ Partial Public Class AddinModule
             ' and the data column differ, and the cascade continues from whichever charts came
             ' before.
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("Y-Deflection 2D Frame").Delete()
 
@@ -270,7 +270,7 @@ Partial Public Class AddinModule
             Dim Axis3 As Excel.Axis
             Dim Axis4 As Excel.Axis
             ExcelChart2 = ExcelSheet.ChartObjects
-            ChartObject2 = ExcelChart2.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject2 = ExcelChart2.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart2 = ChartObject2.Chart
             Chart2.Parent.Name() = "Y-Deflection 2D Frame"
 
@@ -352,7 +352,7 @@ Partial Public Class AddinModule
         'Total Deflection Chart************************************************************************************
         If MyDialogBox.CheckBox3.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("Total Deflection 2D Frame").Delete()
 
@@ -362,7 +362,7 @@ Partial Public Class AddinModule
             Dim Axis5 As Excel.Axis
             Dim Axis6 As Excel.Axis
             ExcelChart3 = ExcelSheet.ChartObjects
-            ChartObject3 = ExcelChart3.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject3 = ExcelChart3.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart3 = ChartObject3.Chart
             Chart3.Parent.Name() = "Total Deflection 2D Frame"
 
@@ -442,7 +442,7 @@ Partial Public Class AddinModule
         'Moment Chart************************************************************************************
         If MyDialogBox.CheckBox4.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("Moment 2D Frame").Delete()
 
@@ -452,7 +452,7 @@ Partial Public Class AddinModule
             Dim Axis7 As Excel.Axis
             Dim Axis8 As Excel.Axis
             ExcelChart4 = ExcelSheet.ChartObjects
-            ChartObject4 = ExcelChart4.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject4 = ExcelChart4.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart4 = ChartObject4.Chart
             Chart4.Parent.Name() = "Moment 2D Frame"
 
@@ -534,7 +534,7 @@ Partial Public Class AddinModule
         'Shear Chart************************************************************************************
         If MyDialogBox.CheckBox5.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("Shear 2D Frame").Delete()
 
@@ -544,7 +544,7 @@ Partial Public Class AddinModule
             Dim Axis9 As Excel.Axis
             Dim Axis10 As Excel.Axis
             ExcelChart5 = ExcelSheet.ChartObjects
-            ChartObject5 = ExcelChart5.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject5 = ExcelChart5.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart5 = ChartObject5.Chart
             Chart5.Parent.Name() = "Shear 2D Frame"
 
@@ -625,7 +625,7 @@ Partial Public Class AddinModule
         'Axial Force Chart************************************************************************************
         If MyDialogBox.CheckBox6.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("Axial Force 2D Frame").Delete()
 
@@ -635,7 +635,7 @@ Partial Public Class AddinModule
             Dim Axis11 As Excel.Axis
             Dim Axis12 As Excel.Axis
             ExcelChart6 = ExcelSheet.ChartObjects
-            ChartObject6 = ExcelChart6.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject6 = ExcelChart6.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart6 = ChartObject6.Chart
             Chart6.Parent.Name() = "Axial Force 2D Frame"
 
@@ -718,7 +718,7 @@ Partial Public Class AddinModule
         '+Side Stress Chart************************************************************************************
         If MyDialogBox.CheckBox7.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("(+) Side Stress 2D Frame").Delete()
 
@@ -728,7 +728,7 @@ Partial Public Class AddinModule
             Dim Axis13 As Excel.Axis
             Dim Axis14 As Excel.Axis
             ExcelChart7 = ExcelSheet.ChartObjects
-            ChartObject7 = ExcelChart7.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject7 = ExcelChart7.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart7 = ChartObject7.Chart
             Chart7.Parent.Name() = "(+) Side Stress 2D Frame"
 
@@ -810,7 +810,7 @@ Partial Public Class AddinModule
         '-Side Stress Chart************************************************************************************
         If MyDialogBox.CheckBox8.Checked = True Then
             LeftPos = LeftPos + 50
-            StartRightPos = StartRightPos + 50
+            TopOffset = TopOffset + 50
             On Error Resume Next
             ExcelSheet.ChartObjects("(-) Side Stress 2D Frame").Delete()
 
@@ -820,7 +820,7 @@ Partial Public Class AddinModule
             Dim Axis15 As Excel.Axis
             Dim Axis16 As Excel.Axis
             ExcelChart8 = ExcelSheet.ChartObjects
-            ChartObject8 = ExcelChart8.Add(RightPoint + LeftPos, StartRow + StartRightPos, ChartWidth, ChartHeight)
+            ChartObject8 = ExcelChart8.Add(RightPoint + LeftPos, ChartTop + TopOffset, ChartWidth, ChartHeight)
             Chart8 = ChartObject8.Chart
             Chart8.Parent.Name() = "(-) Side Stress 2D Frame"
 
