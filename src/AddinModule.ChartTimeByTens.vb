@@ -8,7 +8,7 @@ Partial Public Class AddinModule
     ''' </summary>
     Public Sub ShowFrameCharts22DialogBox()
         Dim FrameCount, ChartTop, StepValue As Integer
-        Dim ChartWidth, ChartHeight, TopOffset, RightPos, StartTopPos, LeftPos, Counter As Integer
+        Dim ChartWidth, ChartHeight, TopOffset, LeftPos As Integer
         Dim RightPoint, RightPointNew As Double
         Dim FinalColumn, m As Integer
         Dim TimeValueStep As Double
