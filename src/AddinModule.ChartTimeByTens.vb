@@ -12,7 +12,7 @@ Partial Public Class AddinModule
         Dim RightPoint, RightPointNew As Double
         Dim FinalColumn, m As Integer
         Dim TimeValueStep As Double
-        Dim SimulationTimeElement, SimulationTime As Double
+        Dim SimulationTimeElement, TargetWidth As Double
         Dim StopIndex As Integer
         Dim CommandLine As String
         Dim StartIndex As Integer
@@ -902,24 +902,24 @@ Partial Public Class AddinModule
 100:
         ExcelApp.ScreenUpdating = True
         MyDialogBox.Dispose()
-        ' SimulationTime holds a width in points here, not a time. It starts as the right edge of
+        ' TargetWidth holds a width in points here, not a time. It starts as the right edge of
         ' column N.
-        SimulationTime = 0
+        TargetWidth = 0
         For FinalColumn = 1 To 14
-            SimulationTime = SimulationTime + ExcelSheet.Cells(1, FinalColumn).Width
+            TargetWidth = TargetWidth + ExcelSheet.Cells(1, FinalColumn).Width
         Next FinalColumn
 
-        RightPointNew = SimulationTime
+        RightPointNew = TargetWidth
 
         ' The target is one chart width plus 25 points past column N. If every column is 48 points
         ' wide, this is 672 + 400 + 25 = 1097. Column W is the first to pass it (672 + 9 * 48 =
         ' 1104), so W10 is selected.
-        SimulationTime = SimulationTime + ChartWidth + 25
+        TargetWidth = TargetWidth + ChartWidth + 25
         ' If columns O to AN together never pass the target, the loop ends with FinalColumn at 41,
         ' which the check after the Select handles.
         For FinalColumn = 15 To 40
             RightPointNew = RightPointNew + ExcelSheet.Cells(1, FinalColumn).Width
-            If RightPointNew > SimulationTime Then
+            If RightPointNew > TargetWidth Then
                 Exit For
             End If
         Next FinalColumn
