@@ -14,7 +14,7 @@ Partial Public Class AddinModule
         Dim TimeValueStep As Double
         Dim SimulationTimeElement, TargetWidth As Double
         Dim StopIndex As Integer
-        Dim CommandLine As String
+        Dim DisplayText As String
         Dim StartIndex As Integer
         Dim Column As Integer
         Dim ButtonClicked As MsgBoxResult
@@ -33,10 +33,10 @@ Partial Public Class AddinModule
         ' the message and skips charting.
         If FrameVar.Cells(3, 2).Value <> "Harmonic Excitation 2D Frame Module" Then
             If FrameVar.Cells(3, 2).Value <> "Time History Excitation 2D Frame Module" Then
-                CommandLine = "Harmonic or Time History Excitation 2D Frame Module template needs to be loaded."
+                DisplayText = "Harmonic or Time History Excitation 2D Frame Module template needs to be loaded."
                 Style = vbOKOnly
                 Title = "2D Frame"
-                ButtonClicked = MsgBox(CommandLine, Style, Title)
+                ButtonClicked = MsgBox(DisplayText, Style, Title)
                 ' This path still runs the selection code at label 100, with ChartWidth still 0.
                 GoTo 100
             End If
@@ -240,12 +240,12 @@ Partial Public Class AddinModule
             CObj(Axis2).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart1.HasLegend = False
-            CommandLine = "X-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "X-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart1
                 ' The title textbox sits at top 1. The plot area is then moved to 30 points from
                 ' the top to leave room for it.
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart1.PlotArea.Top = 30
@@ -338,10 +338,10 @@ Partial Public Class AddinModule
             CObj(Axis4).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart2.HasLegend = False
-            CommandLine = "Y-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "Y-Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart2
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart2.PlotArea.Top = 30
@@ -429,10 +429,10 @@ Partial Public Class AddinModule
             CObj(Axis6).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart3.HasLegend = False
-            CommandLine = "Total Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "Total Deflection at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart3
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart3.PlotArea.Top = 30
@@ -520,10 +520,10 @@ Partial Public Class AddinModule
             CObj(Axis8).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart4.HasLegend = False
-            CommandLine = "Moment at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "Moment at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart4
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart4.PlotArea.Top = 30
@@ -612,10 +612,10 @@ Partial Public Class AddinModule
             CObj(Axis10).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart5.HasLegend = False
-            CommandLine = "Shear at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "Shear at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart5
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart5.PlotArea.Top = 30
@@ -703,10 +703,10 @@ Partial Public Class AddinModule
             CObj(Axis12).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart6.HasLegend = False
-            CommandLine = "Axial Force at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "Axial Force at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart6
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart6.PlotArea.Top = 30
@@ -796,10 +796,10 @@ Partial Public Class AddinModule
             CObj(Axis14).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart7.HasLegend = False
-            CommandLine = "(+) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "(+) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart7
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart7.PlotArea.Top = 30
@@ -888,10 +888,10 @@ Partial Public Class AddinModule
             CObj(Axis16).ExcelAxisGroup.xlPrimary.Format = False
 
             Chart8.HasLegend = False
-            CommandLine = "(-) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
+            DisplayText = "(-) Side Stress at X,Y = " & MyDialogBox.ComboBox2.SelectedItem & " , " & MyDialogBox.ComboBox3.SelectedItem
 
             With Chart8
-                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = CommandLine
+                .Shapes.AddTextbox(Office.MsoTextOrientation.msoTextOrientationHorizontal, 50, 1, 200, 50).TextFrame.Characters().Text = DisplayText
             End With
             ExcelApp.ScreenUpdating = True
             Chart8.PlotArea.Top = 30
@@ -1025,11 +1025,11 @@ ErrHand:
         ExcelApp.ScreenUpdating = True
         MyDialogBox.Dispose()
 
-        CommandLine = "Input Error"
+        DisplayText = "Input Error"
         Style = vbCritical
         Title = "2D Frame"
 
-        ButtonClicked = MsgBox(CommandLine, Style, Title)
+        ButtonClicked = MsgBox(DisplayText, Style, Title)
 
     End Sub
 
