@@ -12,7 +12,7 @@ Partial Public Class AddinModule
         Dim RightPoint, RightPointNew As Double
         Dim FinalColumn, m As Integer
         Dim TimeValueStep As Double
-        Dim SimulationTimeElement, TargetWidth As Double
+        Dim SimulationTime, TargetWidth As Double
         Dim StopIndex As Integer
         Dim DisplayText As String
         Dim StartIndex As Integer
@@ -70,11 +70,11 @@ Partial Public Class AddinModule
 
         'Find actual timestep and plot points
         TimeValueStep = FrameVar.Cells(3, 11).Value
-        SimulationTimeElement = FrameVar.Cells(3, 12).Value
+        SimulationTime = FrameVar.Cells(3, 12).Value
         ' Number of time steps in the run, rounded by CInt to the nearest integer with halves
         ' going to even. With L3 = 2 and K3 = 0.01 this is 200. A zero K3 gives an infinite or
         ' undefined quotient that CInt cannot convert, which lands in ErrHand.
-        StopIndex = CInt(SimulationTimeElement / (TimeValueStep))
+        StopIndex = CInt(SimulationTime / (TimeValueStep))
 
         ' Modal. Everything after this reads the user's choices from the dialog's controls once it
         ' closes.
