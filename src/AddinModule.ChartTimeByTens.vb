@@ -902,7 +902,7 @@ Partial Public Class AddinModule
 100:
         ExcelApp.ScreenUpdating = True
         MyDialogBox.Dispose()
-        ' TargetWidth holds a width in points here, not a time. It starts as the right edge of
+        ' TargetWidth, a width in points, starts as the right edge of
         ' column N.
         TargetWidth = 0
         For FinalColumn = 1 To 14
