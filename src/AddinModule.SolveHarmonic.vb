@@ -12,10 +12,10 @@ Partial Public Class AddinModule
     Private Sub SolveHarmonicExcitation2DFrame()
         On Error GoTo Errhandler
 
-        Dim TF3 As String
-        Dim Bbb As String
+        Dim Msg As String
+        Dim Title As String
         Dim Style As MsgBoxStyle
-        Dim Within As MsgBoxResult
+        Dim Response As MsgBoxResult
 
         Dim ii As Integer
         Dim jj As Integer
@@ -181,14 +181,14 @@ Partial Public Class AddinModule
 
         ' As in the time-history solve, Resume Next skips charts that are not present.
         On Error Resume Next
-        For Each Bbb In New String() {"X-Deflection 2D Frame", "Y-Deflection 2D Frame", "Total Deflection 2D Frame", "Moment 2D Frame", "Shear 2D Frame", _
+        For Each Title In New String() {"X-Deflection 2D Frame", "Y-Deflection 2D Frame", "Total Deflection 2D Frame", "Moment 2D Frame", "Shear 2D Frame", _
                                       "Axial Force 2D Frame", "(+) Side Stress 2D Frame", "(-) Side Stress 2D Frame", "Animated 2D Frame Deflections", _
                                       "2D Frame X Deflections", "2D Frame Y Deflections", "2D Frame Total Deflections", "2D Frame Moment", "2D Frame Shear", _
                                       "2D Frame Axial", "2D Frame Top Stress", "2D Frame Bottom Stress"}
-            Ws.ChartObjects(Bbb).Delete()
+            Ws.ChartObjects(Title).Delete()
         Next
         On Error GoTo Errhandler
-        Bbb = "2D Frame"
+        Title = "2D Frame"
 
         '********************************
         ' Sizes and clears the previous run's results, as the time-history solve does.
@@ -499,10 +499,10 @@ Partial Public Class AddinModule
             DampRatio = lrng.Cells(3, 15).Value
         End If
         If DampRatio < 0 Then
-            TF3 = "The modal damping ratio must be >= 0.0."
+            Msg = "The modal damping ratio must be >= 0.0."
             Style = MsgBoxStyle.OkOnly
-            Bbb = "Harmonic Loaded Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "Harmonic Loaded Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
 
@@ -535,10 +535,10 @@ Partial Public Class AddinModule
             DelT = lrng.Cells(3, 11).Value
             lrng.Cells(3, 11).Value = DelT
             If DelT < 0 Then
-                TF3 = "The time step must be >= 0.0."
+                Msg = "The time step must be >= 0.0."
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "Harmonic Loaded Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "Harmonic Loaded Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         End If
@@ -557,10 +557,10 @@ Partial Public Class AddinModule
             TotalTime = lrng.Cells(3, 12).Value
             lrng.Cells(3, 12).Value = TotalTime
             If TotalTime <= DelT Then
-                TF3 = "The total time must be >= the incremental time step."
+                Msg = "The total time must be >= the incremental time step."
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "Harmonic Loaded Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "Harmonic Loaded Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         End If
@@ -619,11 +619,11 @@ Partial Public Class AddinModule
         ' Above 65000 output rows the user is asked whether to go on, and No ends the run.
         NumLines = CInt(1 / OutInc * NumSteps * 11 * NumElem)
         If NumLines > 65000 Then
-            TF3 = "The total number of output lines = " & NumLines & vbCrLf & vbCrLf & "The number of output lines = number of frame segments x 11 x 1/output steps x Total Time / del T" & vbCrLf & vbCrLf & "The limit for Excel 2003 is 65000 and for Excel 2007 1,000,000." & vbCrLf & vbCrLf & "The number can be reduced by reducing the solution time or increasing the output step value." & vbCrLf & vbCrLf & "Do you want to continue?"
+            Msg = "The total number of output lines = " & NumLines & vbCrLf & vbCrLf & "The number of output lines = number of frame segments x 11 x 1/output steps x Total Time / del T" & vbCrLf & vbCrLf & "The limit for Excel 2003 is 65000 and for Excel 2007 1,000,000." & vbCrLf & vbCrLf & "The number can be reduced by reducing the solution time or increasing the output step value." & vbCrLf & vbCrLf & "Do you want to continue?"
             Style = MsgBoxStyle.YesNo
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            If Within = MsgBoxResult.No Then
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
+            If Response = MsgBoxResult.No Then
                 GoTo 100
             End If
         End If
@@ -825,10 +825,10 @@ Partial Public Class AddinModule
         ExcelApp.ScreenUpdating = True
 
         UF32.Close()
-        TF3 = "2D Frame Harmonic Excitation Solution Complete"
+        Msg = "2D Frame Harmonic Excitation Solution Complete"
         Style = MsgBoxStyle.OkOnly
-        Bbb = "2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "2D Frame"
+        Response = MsgBox(Msg, Style, Title)
 
 100:
         If Not UF32 Is Nothing Then UF32.Close()
@@ -837,10 +837,10 @@ Partial Public Class AddinModule
         Exit Sub
 
 Errhandler:
-        TF3 = "Input Error"
+        Msg = "Input Error"
         Style = MsgBoxStyle.Critical
-        Bbb = "2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "2D Frame"
+        Response = MsgBox(Msg, Style, Title)
         If Not UF32 Is Nothing Then UF32.Close()
         If Not UF31 Is Nothing Then UF31.Dispose()
         ExcelApp.ScreenUpdating = True

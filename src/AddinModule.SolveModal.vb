@@ -11,10 +11,10 @@ Partial Public Class AddinModule
     Private Sub SolveModal2DFrame()
         On Error GoTo Errhandler
 
-        Dim TF3 As String
-        Dim Bbb As String
+        Dim Msg As String
+        Dim Title As String
         Dim Style As MsgBoxStyle
-        Dim Within As MsgBoxResult
+        Dim Response As MsgBoxResult
 
         Dim ii As Integer
         Dim jj As Integer
@@ -402,10 +402,10 @@ Partial Public Class AddinModule
         ExcelApp.ScreenUpdating = True
         UF32.Close()
         UF32 = Nothing
-        TF3 = "2D Frame Modal Solution Complete"
+        Msg = "2D Frame Modal Solution Complete"
         Style = MsgBoxStyle.OkOnly
-        Bbb = "Modal 2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "Modal 2D Frame"
+        Response = MsgBox(Msg, Style, Title)
 
 100:
         ' Common exit for completion, cancel and validation failures.
@@ -414,10 +414,10 @@ Partial Public Class AddinModule
         Exit Sub
 
 Errhandler:
-        TF3 = "Input Error"
+        Msg = "Input Error"
         Style = MsgBoxStyle.Critical
-        Bbb = "2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "2D Frame"
+        Response = MsgBox(Msg, Style, Title)
         If Not UF32 Is Nothing Then UF32.Close()
         ExcelApp.ScreenUpdating = True
     End Sub

@@ -22,11 +22,11 @@ Partial Public Class AddinModule
         '-----------------------------------------------------
         On Error GoTo Errhandler
 
-        Dim TF3 As String
-        Dim Bbb As String
+        Dim Msg As String
+        Dim Title As String
         Dim Cantname As String
         Dim Style As MsgBoxStyle
-        Dim Within As MsgBoxResult
+        Dim Response As MsgBoxResult
 
         Dim ii As Integer
         Dim jj As Integer
@@ -245,80 +245,80 @@ Partial Public Class AddinModule
         lrng = CType(Ws, Excel._Worksheet).Range("A1")
         '************************************************************
         If lrng.Cells(3, 2).Value <> "Time History Excitation 2D Frame Module" Then
-            TF3 = "Time History Excitation 2D Frame Module template needs to be loaded."
+            Msg = "Time History Excitation 2D Frame Module template needs to be loaded."
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
 
         For ii = 0 To 8
             If IsNumeric(lrng.Cells(6, 2 + ii).Value) = False Then
-                TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+                Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "2D Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "2D Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         Next
 
         For ii = 0 To 2
             If IsNumeric(lrng.Cells(37, 2 + ii).Value) = False Then
-                TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+                Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "2D Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "2D Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         Next
 
         If lrng.Cells(5, 3).Value <> "node i" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(3, 16).Value <> "About" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(5, 7).Value <> "E" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(5, 8).Value <> "I" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(36, 2).Value <> "Node #" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(36, 3).Value <> "x" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
         If lrng.Cells(36, 4).Value <> "y" Then
-            TF3 = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
+            Msg = "2D Frame template needs to be loaded; or it has" & vbCrLf & "been changed and needs to be reloaded; or" & vbCrLf & "there is insufficient beam data"
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
 
@@ -1417,10 +1417,10 @@ Partial Public Class AddinModule
         Grav = lrng.Cells(3, 9).Value
 
         If Grav <= 0 Then
-            TF3 = "Positive gravitational constant required."
+            Msg = "Positive gravitational constant required."
             Style = MsgBoxStyle.OkOnly
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
 
@@ -1812,10 +1812,10 @@ Partial Public Class AddinModule
             If ii >= 2 Then
                 ' Equal consecutive times pass this check; only a decrease is rejected.
                 If TimeVal(ii) < TimeVal(ii - 1) Then
-                    TF3 = "Monotonically increasing time steps required."
+                    Msg = "Monotonically increasing time steps required."
                     Style = MsgBoxStyle.OkOnly
-                    Bbb = "Time History Loaded Frame"
-                    Within = MsgBox(TF3, Style, Bbb)
+                    Title = "Time History Loaded Frame"
+                    Response = MsgBox(Msg, Style, Title)
                     GoTo 100
                 End If
             End If
@@ -1851,10 +1851,10 @@ Partial Public Class AddinModule
         End If
 
         If DampRatio < 0 Then
-            TF3 = "The modal damping ratio must be >= 0.0."
+            Msg = "The modal damping ratio must be >= 0.0."
             Style = MsgBoxStyle.OkOnly
-            Bbb = "Time History Loaded Frame"
-            Within = MsgBox(TF3, Style, Bbb)
+            Title = "Time History Loaded Frame"
+            Response = MsgBox(Msg, Style, Title)
             GoTo 100
         End If
 
@@ -1883,10 +1883,10 @@ Partial Public Class AddinModule
             DelT = lrng.Cells(3, 11).Value
             lrng.Cells(3, 11).Value = DelT
             If DelT < 0 Then
-                TF3 = "The time step must be >= 0.0."
+                Msg = "The time step must be >= 0.0."
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "Time History Loaded Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "Time History Loaded Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         End If
@@ -1905,10 +1905,10 @@ Partial Public Class AddinModule
             lrng.Cells(3, 12).Value = TotalTime
             ' The total time must exceed the step so that at least one step is taken.
             If TotalTime <= DelT Then
-                TF3 = "The total time must be >= the incremental time step."
+                Msg = "The total time must be >= the incremental time step."
                 Style = MsgBoxStyle.OkOnly
-                Bbb = "Time History Loaded Frame"
-                Within = MsgBox(TF3, Style, Bbb)
+                Title = "Time History Loaded Frame"
+                Response = MsgBox(Msg, Style, Title)
                 GoTo 100
             End If
         End If
@@ -1981,15 +1981,15 @@ Partial Public Class AddinModule
         NumLines = CInt(1 / OutInc * NumSteps * 11 * NumElem)
         ' Above 65000 rows the user is asked whether to go on, and No ends the run.
         If NumLines > 65000 Then
-            TF3 = "The total number of output lines = " & NumLines & vbCrLf & vbCrLf & "The number of output lines = number of frame segments x 11 x 1/output steps x Total Time / del T" & vbCrLf & vbCrLf & "The limit for Excel 2003 is 65000 and for Excel 2007 1,000,000." & vbCrLf & vbCrLf & "The number can be reduced by reducing the solution time or increasing the output step value." & vbCrLf & vbCrLf & "Do you want to continue?"
+            Msg = "The total number of output lines = " & NumLines & vbCrLf & vbCrLf & "The number of output lines = number of frame segments x 11 x 1/output steps x Total Time / del T" & vbCrLf & vbCrLf & "The limit for Excel 2003 is 65000 and for Excel 2007 1,000,000." & vbCrLf & vbCrLf & "The number can be reduced by reducing the solution time or increasing the output step value." & vbCrLf & vbCrLf & "Do you want to continue?"
             Style = MsgBoxStyle.YesNo
-            Bbb = "2D Frame"
-            Within = MsgBox(TF3, Style, Bbb)
-            If Within = MsgBoxResult.Yes Then
+            Title = "2D Frame"
+            Response = MsgBox(Msg, Style, Title)
+            If Response = MsgBoxResult.Yes Then
                 ExcelApp.ScreenUpdating = True
                 ExcelApp.ScreenUpdating = False
             End If
-            If Within = MsgBoxResult.No Then
+            If Response = MsgBoxResult.No Then
                 GoTo 100
             End If
         End If
@@ -2450,10 +2450,10 @@ Partial Public Class AddinModule
         ExcelApp.ScreenUpdating = True
 
         UF32.Close()
-        TF3 = "2D Frame Time History Excitation Solution Complete"
+        Msg = "2D Frame Time History Excitation Solution Complete"
         Style = MsgBoxStyle.OkOnly
-        Bbb = "Modal 2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "Modal 2D Frame"
+        Response = MsgBox(Msg, Style, Title)
 
 100:
         ' Common exit for completion, cancel and validation failures; screen updating is
@@ -2467,10 +2467,10 @@ Partial Public Class AddinModule
 Errhandler:
         If Not UF32 Is Nothing Then UF32.Close()
         If Not UF31 Is Nothing Then UF31.Dispose()
-        TF3 = "Input Error"
+        Msg = "Input Error"
         Style = MsgBoxStyle.Critical
-        Bbb = "2D Frame"
-        Within = MsgBox(TF3, Style, Bbb)
+        Title = "2D Frame"
+        Response = MsgBox(Msg, Style, Title)
         ExcelApp.ScreenUpdating = True
     End Sub
 
