@@ -161,8 +161,8 @@ Partial Public Class AddinModule
         Dim KCondObj(,) As Object
         Dim ModeShapes(,) As Object
 
-        Dim UF31 As pModes
-        Dim UF32 As FrameCharts5
+        Dim ModeForm As pModes
+        Dim ProgressForm As FrameCharts5
 
         Dim Ws As Excel.Worksheet = CType(ExcelApp.ActiveSheet, Excel.Worksheet)
         Dim lrng As Excel.Range
@@ -230,16 +230,16 @@ Partial Public Class AddinModule
 
         '*************************************************
         ' pModes: CheckBox1 is the go-ahead, CheckBox3-7 choose modes 1-5.
-        UF31 = New pModes
-        UF31.ShowDialog()
-        If UF31.CheckBox1.Checked = False Then
+        ModeForm = New pModes
+        ModeForm.ShowDialog()
+        If ModeForm.CheckBox1.Checked = False Then
             GoTo 100
         End If
 
         ' FrameCharts5 shows progress; its CheckBox1 is the cancel flag tested at each checkpoint.
-        UF32 = ShowProgress(1)
+        ProgressForm = ShowProgress(1)
         ExcelApp.ScreenUpdating = False
-        If ProgressCancelled(UF32, 1) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 1) Then GoTo 100
 
         '***************************************
         ' Element rows are read until column C is blank, at most 30. Density must be > 0 (checked
@@ -357,7 +357,7 @@ Partial Public Class AddinModule
             Next jj
         Next ii
 
-        If ProgressCancelled(UF32, 9) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 9) Then GoTo 100
 
         '********************************************************************************
         '   node restraints, loads with their frequency and phase, springs and weights
@@ -445,7 +445,7 @@ Partial Public Class AddinModule
         ' Static condensation: KCondObj = Kmm - Kms·Kss^-1·Ksm.
         Call CondenseStiffness(KOrd, MassIdx, MassDof, SlaveIdx, SlaveDim, KmsKssInv, KCondObj)
 
-        If ProgressCancelled(UF32, 10) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 10) Then GoTo 100
 
         '*****************************************
         '   natural frequencies and mode shapes
@@ -459,7 +459,7 @@ Partial Public Class AddinModule
             lrng.Cells(68, 4 + 2 * ii).Value = Freq(ii)
         Next
 
-        Dim ModeBoxes() As CheckBox = {Nothing, UF31.CheckBox3, UF31.CheckBox4, UF31.CheckBox5, UF31.CheckBox6, UF31.CheckBox7}
+        Dim ModeBoxes() As CheckBox = {Nothing, ModeForm.CheckBox3, ModeForm.CheckBox4, ModeForm.CheckBox5, ModeForm.CheckBox6, ModeForm.CheckBox7}
         ReDim ModeFlag(5)
         NumSel = 0
         For ii = 1 To 5
@@ -567,7 +567,7 @@ Partial Public Class AddinModule
 
         ExcelApp.ScreenUpdating = False
 
-        If ProgressCancelled(UF32, 10) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 10) Then GoTo 100
 
         '*****************************************
         '   modal response, one loaded node at a time
@@ -691,7 +691,7 @@ Partial Public Class AddinModule
         lrng.Cells(74, 7).Value = AllY(MinNode)
         lrng.Cells(74, 8).Value = MinDispTime
 
-        If ProgressCancelled(UF32, 10) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 10) Then GoTo 100
 
         ' Clears the old output block from E78 before new rows are written.
         PinNodeNameX = CountFilled(lrng, 78, 5, True)
@@ -715,7 +715,7 @@ Partial Public Class AddinModule
         KRed = SubMatrix(KOrd, FreeDof, NumFree)
         Call InverseMatrix(NumFree, KRed, KInv)
 
-        If ProgressCancelled(UF32, 10) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 10) Then GoTo 100
 
         '*****************************************
         '   segment results for each output time
@@ -728,7 +728,7 @@ Partial Public Class AddinModule
             ' Four progress checkpoints, one per fifth of the steps, in order and at most once.
             If ii > (ProgStage + 1) * NumSteps / 5 And ProgStage < 4 Then
                 ProgStage = ProgStage + 1
-                If ProgressCancelled(UF32, 10) Then GoTo 100
+                If ProgressCancelled(ProgressForm, 10) Then GoTo 100
             End If
 
             ' The time goes in column E on the first row of each block of 11·NumElem rows.
@@ -803,7 +803,7 @@ Partial Public Class AddinModule
         Next ii
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
 
         lrng.Cells(71, 5).Value = MaxStress
@@ -824,15 +824,15 @@ Partial Public Class AddinModule
 
         ExcelApp.ScreenUpdating = True
 
-        UF32.Close()
+        ProgressForm.Close()
         Msg = "2D Frame Harmonic Excitation Solution Complete"
         Style = MsgBoxStyle.OkOnly
         Title = "2D Frame"
         Response = MsgBox(Msg, Style, Title)
 
 100:
-        If Not UF32 Is Nothing Then UF32.Close()
-        If Not UF31 Is Nothing Then UF31.Dispose()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
+        If Not ModeForm Is Nothing Then ModeForm.Dispose()
         ExcelApp.ScreenUpdating = True
         Exit Sub
 
@@ -841,8 +841,8 @@ Errhandler:
         Style = MsgBoxStyle.Critical
         Title = "2D Frame"
         Response = MsgBox(Msg, Style, Title)
-        If Not UF32 Is Nothing Then UF32.Close()
-        If Not UF31 Is Nothing Then UF31.Dispose()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
+        If Not ModeForm Is Nothing Then ModeForm.Dispose()
         ExcelApp.ScreenUpdating = True
     End Sub
 

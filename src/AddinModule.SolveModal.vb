@@ -90,7 +90,7 @@ Partial Public Class AddinModule
         Dim KCondObj(,) As Object
         Dim ModeShapes(,) As Object
 
-        Dim UF32 As FrameCharts5
+        Dim ProgressForm As FrameCharts5
         Dim Chart As Excel.ChartObjects
         Dim ChartObject As Excel.ChartObject
         Dim ChartVal As Excel.Chart
@@ -219,7 +219,7 @@ Partial Public Class AddinModule
             If Not ReadNodeSprings(lrng, ii, SpringX, SpringY, SpringR, NodeWeight, KAll) Then GoTo 100
         Next
 
-        UF32 = ShowProgress(1)
+        ProgressForm = ShowProgress(1)
         ExcelApp.ScreenUpdating = False
 
         ' Half of each segment's weight (density x area x length) and the node weights, over
@@ -242,7 +242,7 @@ Partial Public Class AddinModule
             Next
         Next
 
-        If ProgressCancelled(UF32, 25) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 25) Then GoTo 100
 
         '*****************************************
         '   condensation of the free DOFs without mass
@@ -273,7 +273,7 @@ Partial Public Class AddinModule
             MassCond(ii, ii) = MassAll(MassIdx(ii))
         Next
 
-        If ProgressCancelled(UF32, 25) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 25) Then GoTo 100
 
         '*****************************************
         '   natural frequencies and mode shapes
@@ -309,7 +309,7 @@ Partial Public Class AddinModule
             Next
         Next
 
-        If ProgressCancelled(UF32, 25) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 25) Then GoTo 100
 
         '*****************************************
         '   11 rows per element from row 70
@@ -397,11 +397,11 @@ Partial Public Class AddinModule
         On Error GoTo Errhandler
 
         For ii = 1 To 25
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         ExcelApp.ScreenUpdating = True
-        UF32.Close()
-        UF32 = Nothing
+        ProgressForm.Close()
+        ProgressForm = Nothing
         Msg = "2D Frame Modal Solution Complete"
         Style = MsgBoxStyle.OkOnly
         Title = "Modal 2D Frame"
@@ -409,7 +409,7 @@ Partial Public Class AddinModule
 
 100:
         ' Common exit for completion, cancel and validation failures.
-        If Not UF32 Is Nothing Then UF32.Close()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
         ExcelApp.ScreenUpdating = True
         Exit Sub
 
@@ -418,7 +418,7 @@ Errhandler:
         Style = MsgBoxStyle.Critical
         Title = "2D Frame"
         Response = MsgBox(Msg, Style, Title)
-        If Not UF32 Is Nothing Then UF32.Close()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
         ExcelApp.ScreenUpdating = True
     End Sub
 

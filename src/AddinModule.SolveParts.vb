@@ -448,29 +448,29 @@ Partial Public Class AddinModule
     ''' CheckBox1 is the cancel flag.
     ''' </summary>
     Private Function ShowProgress(ByVal StepSize As Integer) As FrameCharts5
-        Dim UF32 As New FrameCharts5
+        Dim ProgressForm As New FrameCharts5
 
-        UF32.Show()
+        ProgressForm.Show()
         System.Windows.Forms.Application.DoEvents()
-        UF32.CheckBox1.Checked = False
-        UF32.ProgressBar1.Minimum = 0
-        UF32.ProgressBar1.Maximum = 100
-        UF32.ProgressBar1.Step = StepSize
-        Return UF32
+        ProgressForm.CheckBox1.Checked = False
+        ProgressForm.ProgressBar1.Minimum = 0
+        ProgressForm.ProgressBar1.Maximum = 100
+        ProgressForm.ProgressBar1.Step = StepSize
+        Return ProgressForm
     End Function
 
     ''' <summary>
     ''' A progress checkpoint: advances the bar Steps steps, lets the form respond and tells whether
     ''' the user has ticked cancel.
     ''' </summary>
-    Private Function ProgressCancelled(ByVal UF32 As FrameCharts5, ByVal Steps As Integer) As Boolean
+    Private Function ProgressCancelled(ByVal ProgressForm As FrameCharts5, ByVal Steps As Integer) As Boolean
         Dim ii As Integer
 
         For ii = 1 To Steps
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next
         System.Windows.Forms.Application.DoEvents()
-        Return UF32.CheckBox1.Checked = True
+        Return ProgressForm.CheckBox1.Checked = True
     End Function
 
     ''' <summary>

@@ -111,7 +111,7 @@ Partial Public Class AddinModule
         Dim KInv(,) As Double
         Dim ChartData(,) As Double
 
-        Dim UF32 As FrameCharts5
+        Dim ProgressForm As FrameCharts5
         Dim ChObj As Excel.ChartObject
         Dim Ch As Excel.Chart
 
@@ -154,7 +154,7 @@ Partial Public Class AddinModule
             lrng.Cells(67, 2 + ii).Interior.ColorIndex = 15
         Next
 
-        UF32 = ShowProgress(10)
+        ProgressForm = ShowProgress(10)
         ExcelApp.ScreenUpdating = False
 
         '***************************************
@@ -319,7 +319,7 @@ Partial Public Class AddinModule
             Next jj
         Next ii
 
-        If ProgressCancelled(UF32, 1) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 1) Then GoTo 100
 
         '********************************************************************************
         '   node displacements, loads, springs and concentrated weights
@@ -367,7 +367,7 @@ Partial Public Class AddinModule
         KRed = SubMatrix(KAll, FreeDof, NumFree)
         Call InverseMatrix(NumFree, KRed, KInv)
 
-        If ProgressCancelled(UF32, 5) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 5) Then GoTo 100
 
         ' ModalFrameStress gives the free displacements due to the prescribed ones (its load term
         ' is zero); the response to the loads, KInv times the free loads, is added to them.
@@ -429,7 +429,7 @@ Partial Public Class AddinModule
             FrameDist = FrameDist + ElLen(jj)
         Next jj
 
-        If ProgressCancelled(UF32, 3) Then GoTo 100
+        If ProgressCancelled(ProgressForm, 3) Then GoTo 100
 
         '*****************************************
         '   charts against the distance along the frame
@@ -459,11 +459,11 @@ Partial Public Class AddinModule
         Next
         On Error GoTo Errhandler
 
-        UF32.ProgressBar1.PerformStep()
+        ProgressForm.ProgressBar1.PerformStep()
         ExcelApp.ScreenUpdating = True
 
-        UF32.Close()
-        UF32 = Nothing
+        ProgressForm.Close()
+        ProgressForm = Nothing
         Msg = "2D Frame Static Solution Complete"
         Style = MsgBoxStyle.OkOnly
         Title = "Static 2D Frame"
@@ -471,7 +471,7 @@ Partial Public Class AddinModule
 
 100:
         ' Common exit for completion, cancel and validation failures.
-        If Not UF32 Is Nothing Then UF32.Close()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
         ExcelApp.ScreenUpdating = True
         Exit Sub
 
@@ -480,7 +480,7 @@ Errhandler:
         Style = MsgBoxStyle.Critical
         Title = "2D Frame"
         Response = MsgBox(Msg, Style, Title)
-        If Not UF32 Is Nothing Then UF32.Close()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
         ExcelApp.ScreenUpdating = True
     End Sub
 

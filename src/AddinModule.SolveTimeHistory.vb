@@ -235,8 +235,8 @@ Partial Public Class AddinModule
         Dim MassCopy(,) As Object
         Dim Kss(,) As Object
 
-        Dim UF31 As pModes
-        Dim UF32 As FrameCharts5
+        Dim ModeForm As pModes
+        Dim ProgressForm As FrameCharts5
 
         Dim Ws As Excel.Worksheet = CType(ExcelApp.ActiveSheet, Excel.Worksheet)
         Dim lrng As Excel.Range
@@ -649,31 +649,31 @@ Partial Public Class AddinModule
         End With
 
         '*************************************************
-        UF31 = New pModes
-        UF31.ShowDialog()
+        ModeForm = New pModes
+        ModeForm.ShowDialog()
         ' The dialog's CheckBox1 must be ticked for the run to go on. Otherwise the routine
         ' exits with the sheet already cleared and headed, and nothing computed.
-        If UF31.CheckBox1.Checked = False Then
+        If ModeForm.CheckBox1.Checked = False Then
             GoTo 100
         End If
 
-        UF32 = New FrameCharts5
-        UF32.Show()
+        ProgressForm = New FrameCharts5
+        ProgressForm.Show()
         ' DoEvents lets the form draw and the cancel box be clicked. CheckBox1 on this form is
         ' the cancel flag; it is tested at each checkpoint, and checking it jumps to the
         ' common exit.
         System.Windows.Forms.Application.DoEvents()
-        UF32.CheckBox1.Checked = False
+        ProgressForm.CheckBox1.Checked = False
 
         '==============================================================
-        UF32.ProgressBar1.Minimum = 0
-        UF32.ProgressBar1.Maximum = 100
-        UF32.ProgressBar1.Step = 1
-        UF32.ProgressBar1.PerformStep()
+        ProgressForm.ProgressBar1.Minimum = 0
+        ProgressForm.ProgressBar1.Maximum = 100
+        ProgressForm.ProgressBar1.Step = 1
+        ProgressForm.ProgressBar1.PerformStep()
 
         ExcelApp.ScreenUpdating = False
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
         ExcelApp.ScreenUpdating = False
@@ -1298,10 +1298,10 @@ Partial Public Class AddinModule
 
         ' Progress steps total 100 over a full run: 1 at the start, 9 here, then blocks of 10.
         For ii = 1 To 9
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
 
@@ -1638,10 +1638,10 @@ Partial Public Class AddinModule
         Next
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
 
@@ -1680,31 +1680,31 @@ Partial Public Class AddinModule
 
         ReDim ModeFlag(5)
         NumSel = 0
-        If UF31.CheckBox3.Checked = True Then
+        If ModeForm.CheckBox3.Checked = True Then
             ModeFlag(1) = 1
             NumSel = NumSel + 1
         Else
             ModeFlag(1) = 0
         End If
-        If UF31.CheckBox4.Checked = True Then
+        If ModeForm.CheckBox4.Checked = True Then
             ModeFlag(2) = 1
             NumSel = NumSel + 1
         Else
             ModeFlag(2) = 0
         End If
-        If UF31.CheckBox5.Checked = True Then
+        If ModeForm.CheckBox5.Checked = True Then
             ModeFlag(3) = 1
             NumSel = NumSel + 1
         Else
             ModeFlag(3) = 0
         End If
-        If UF31.CheckBox6.Checked = True Then
+        If ModeForm.CheckBox6.Checked = True Then
             ModeFlag(4) = 1
             NumSel = NumSel + 1
         Else
             ModeFlag(4) = 0
         End If
-        If UF31.CheckBox7.Checked = True Then
+        If ModeForm.CheckBox7.Checked = True Then
             ModeFlag(5) = 1
             NumSel = NumSel + 1
         Else
@@ -1916,10 +1916,10 @@ Partial Public Class AddinModule
         ExcelApp.ScreenUpdating = False
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
 
@@ -2077,10 +2077,10 @@ Partial Public Class AddinModule
         lrng.Cells(74, 8).Value = MinDispTime
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
 
@@ -2146,10 +2146,10 @@ Partial Public Class AddinModule
         Call InverseMatrix(NumFree, KRed, KInv)
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
         System.Windows.Forms.Application.DoEvents()
-        If UF32.CheckBox1.Checked = True Then
+        If ProgressForm.CheckBox1.Checked = True Then
             GoTo 100
         End If
 
@@ -2166,40 +2166,40 @@ Partial Public Class AddinModule
             If ii > NumSteps / 5 And ProgStage = 0 Then
                 ProgStage = 1
                 For pgi = 1 To 10
-                    UF32.ProgressBar1.PerformStep()
+                    ProgressForm.ProgressBar1.PerformStep()
                 Next
                 System.Windows.Forms.Application.DoEvents()
-                If UF32.CheckBox1.Checked = True Then
+                If ProgressForm.CheckBox1.Checked = True Then
                     GoTo 100
                 End If
             End If
             If ii > 2 * NumSteps / 5 And ProgStage = 1 Then
                 ProgStage = 2
                 For pgi = 1 To 10
-                    UF32.ProgressBar1.PerformStep()
+                    ProgressForm.ProgressBar1.PerformStep()
                 Next
                 System.Windows.Forms.Application.DoEvents()
-                If UF32.CheckBox1.Checked = True Then
+                If ProgressForm.CheckBox1.Checked = True Then
                     GoTo 100
                 End If
             End If
             If ii > 3 * NumSteps / 5 And ProgStage = 2 Then
                 ProgStage = 3
                 For pgi = 1 To 10
-                    UF32.ProgressBar1.PerformStep()
+                    ProgressForm.ProgressBar1.PerformStep()
                 Next
                 System.Windows.Forms.Application.DoEvents()
-                If UF32.CheckBox1.Checked = True Then
+                If ProgressForm.CheckBox1.Checked = True Then
                     GoTo 100
                 End If
             End If
             If ii > 4 * NumSteps / 5 And ProgStage = 3 Then
                 ProgStage = 4
                 For pgi = 1 To 10
-                    UF32.ProgressBar1.PerformStep()
+                    ProgressForm.ProgressBar1.PerformStep()
                 Next
                 System.Windows.Forms.Application.DoEvents()
-                If UF32.CheckBox1.Checked = True Then
+                If ProgressForm.CheckBox1.Checked = True Then
                     GoTo 100
                 End If
             End If
@@ -2428,7 +2428,7 @@ Partial Public Class AddinModule
         Next ii
 
         For ii = 1 To 10
-            UF32.ProgressBar1.PerformStep()
+            ProgressForm.ProgressBar1.PerformStep()
         Next ii
 
         lrng.Cells(71, 5).Value = MaxStress
@@ -2449,7 +2449,7 @@ Partial Public Class AddinModule
 
         ExcelApp.ScreenUpdating = True
 
-        UF32.Close()
+        ProgressForm.Close()
         Msg = "2D Frame Time History Excitation Solution Complete"
         Style = MsgBoxStyle.OkOnly
         Title = "Modal 2D Frame"
@@ -2459,14 +2459,14 @@ Partial Public Class AddinModule
         ' Common exit for completion, cancel and validation failures; screen updating is
         ' restored and the progress form closed on every path that reaches it.
         ExcelApp.ScreenUpdating = True
-        If Not UF32 Is Nothing Then UF32.Close()
-        If Not UF31 Is Nothing Then UF31.Dispose()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
+        If Not ModeForm Is Nothing Then ModeForm.Dispose()
         Exit Sub
 
 ' Reached for runtime errors raised outside the chart deletions.
 Errhandler:
-        If Not UF32 Is Nothing Then UF32.Close()
-        If Not UF31 Is Nothing Then UF31.Dispose()
+        If Not ProgressForm Is Nothing Then ProgressForm.Close()
+        If Not ModeForm Is Nothing Then ModeForm.Dispose()
         Msg = "Input Error"
         Style = MsgBoxStyle.Critical
         Title = "2D Frame"
