@@ -24,7 +24,7 @@ Partial Public Class AddinModule
 
         Dim Msg As String
         Dim Title As String
-        Dim Cantname As String
+        Dim SheetName As String
         Dim Style As MsgBoxStyle
         Dim Response As MsgBoxResult
 
@@ -39,7 +39,7 @@ Partial Public Class AddinModule
         Dim pgi As Integer
         Dim RowCtr As Integer
         Dim OutStep As Integer
-        Dim ifvalue As Integer
+        Dim ExtraSegs As Integer
         Dim NumSeg As Integer
         Dim NumElem As Integer
         Dim NumNodes As Integer
@@ -66,7 +66,7 @@ Partial Public Class AddinModule
         Dim MinNode As Integer
         Dim MaxDispStep As Integer
         Dim MinDispStep As Integer
-        Dim lmax1 As Integer
+        Dim CommentHeight As Integer
         Dim ll As Integer
 
         Dim PinNodeNameX As Long
@@ -344,7 +344,7 @@ Partial Public Class AddinModule
             Next
         Next
 
-        Cantname = Ws.Name
+        SheetName = Ws.Name
 
         ' Deleting a chart that is not present raises an error, which Resume Next skips. After
         ' the last one, later runtime errors go to Errhandler again.
@@ -420,7 +420,7 @@ Partial Public Class AddinModule
             Next nn
         Next ii
 
-        lmax1 = 100
+        CommentHeight = 100
         ll = 100
 
         '*************************************************
@@ -455,7 +455,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Modal Frequency, Hz.")
         End With
@@ -465,7 +465,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("1st Mode, Hz.")
         End With
@@ -474,7 +474,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("2nd Mode, Hz.")
         End With
@@ -483,7 +483,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("3rd Mode, Hz.")
         End With
@@ -492,7 +492,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("4th Mode, Hz.")
         End With
@@ -501,7 +501,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("5th Mode, Hz.")
         End With
@@ -551,7 +551,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Time.")
         End With
@@ -561,7 +561,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Segment Number.  Each segment is divided into 10 subsegments.")
         End With
@@ -571,7 +571,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("x coordinate.")
         End With
@@ -580,7 +580,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("y coordinate.")
         End With
@@ -589,7 +589,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Deflection in the global x-direction.")
         End With
@@ -598,7 +598,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Deflection in the global y-direction.")
         End With
@@ -607,7 +607,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Moment force at this location.")
         End With
@@ -616,7 +616,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Shear force at this location.")
         End With
@@ -625,7 +625,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Axial force at this location.")
         End With
@@ -634,7 +634,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Stress (+) side of the segment.")
         End With
@@ -643,7 +643,7 @@ Partial Public Class AddinModule
             .Visible = False
             .Shape.TextFrame.Characters.Font.Bold = False
             .Shape.TextFrame.Characters.Font.Size = 8
-            .Shape.Height = lmax1
+            .Shape.Height = CommentHeight
             .Shape.Width = ll
             .Text("Stress (-) side of the segment.")
         End With
@@ -685,18 +685,18 @@ Partial Public Class AddinModule
         Do While Not IsNothing(lrng.Cells(6 + RowCtr, 3).Value)
             For ii = 13 To 16
                 If IsNothing(lrng.Cells(6 + RowCtr, ii).Value) Or lrng.Cells(6 + RowCtr, ii).Value = 0 Then
-                    ifvalue = 0
+                    ExtraSegs = 0
                 Else
-                    ifvalue = 9
+                    ExtraSegs = 9
                     GoTo 11
                 End If
             Next ii
 
             For ii = 10 To 10
                 If IsNothing(lrng.Cells(6 + RowCtr, ii).Value) Or lrng.Cells(6 + RowCtr, ii).Value = 0 Then
-                    ifvalue = 0
+                    ExtraSegs = 0
                 Else
-                    ifvalue = 9
+                    ExtraSegs = 9
                     Exit For
                 End If
             Next ii
@@ -706,7 +706,7 @@ Partial Public Class AddinModule
             ' An element row counts as 10 segments if its density cell (column J) or any of
             ' columns M–P is non-zero, and as 1 otherwise. This count sizes the Seg arrays and
             ' must agree with the HasMass test in the element loop.
-            NumSeg = NumSeg + 1 + ifvalue
+            NumSeg = NumSeg + 1 + ExtraSegs
             If RowCtr = 30 Then
                 Exit Do
             End If
