@@ -416,7 +416,7 @@ Partial Public Class AddinModule
     Private Sub WriteHeading(ByVal Cell As Excel.Range, ByVal Text As String, Optional ByVal Note As String = "")
         Cell.Value = Text
         Cell.Font.Bold = True
-        Cell.HorizontalAlignment = -4108
+        Cell.HorizontalAlignment = Excel.Constants.xlCenter
         Cell.ShrinkToFit = True
         If Note <> "" Then
             With Cell.AddComment

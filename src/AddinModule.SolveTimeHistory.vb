@@ -432,22 +432,22 @@ Partial Public Class AddinModule
         lrng.Cells(68, 13).Value = "Mode 5"
 
         lrng.Cells(68, 4).Font.Bold = True
-        lrng.Cells(68, 4).HorizontalAlignment = -4108
+        lrng.Cells(68, 4).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 4).ShrinkToFit = True
         lrng.Cells(68, 5).Font.Bold = True
-        lrng.Cells(68, 5).HorizontalAlignment = -4108
+        lrng.Cells(68, 5).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 5).ShrinkToFit = True
         lrng.Cells(68, 7).Font.Bold = True
-        lrng.Cells(68, 7).HorizontalAlignment = -4108
+        lrng.Cells(68, 7).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 7).ShrinkToFit = True
         lrng.Cells(68, 9).Font.Bold = True
-        lrng.Cells(68, 9).HorizontalAlignment = -4108
+        lrng.Cells(68, 9).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 9).ShrinkToFit = True
         lrng.Cells(68, 11).Font.Bold = True
-        lrng.Cells(68, 11).HorizontalAlignment = -4108
+        lrng.Cells(68, 11).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 11).ShrinkToFit = True
         lrng.Cells(68, 13).Font.Bold = True
-        lrng.Cells(68, 13).HorizontalAlignment = -4108
+        lrng.Cells(68, 13).HorizontalAlignment = Excel.Constants.xlCenter
         lrng.Cells(68, 13).ShrinkToFit = True
 
         '****************************
@@ -514,7 +514,7 @@ Partial Public Class AddinModule
 
         For ii = 0 To 3
             lrng.Cells(70, 5 + ii).Font.Bold = True
-            lrng.Cells(70, 5 + ii).HorizontalAlignment = -4108
+            lrng.Cells(70, 5 + ii).HorizontalAlignment = Excel.Constants.xlCenter
             lrng.Cells(70, 5 + ii).ShrinkToFit = True
         Next
 
@@ -524,7 +524,7 @@ Partial Public Class AddinModule
         lrng.Cells(74, 4).Value = "Min Displ."
         For ii = 0 To 3
             lrng.Cells(71 + ii, 4).Font.Bold = True
-            lrng.Cells(71 + ii, 4).HorizontalAlignment = -4108
+            lrng.Cells(71 + ii, 4).HorizontalAlignment = Excel.Constants.xlCenter
             lrng.Cells(71 + ii, 4).ShrinkToFit = True
         Next
 
@@ -542,7 +542,7 @@ Partial Public Class AddinModule
 
         For ii = 0 To 10
             lrng.Cells(77, 5 + ii).Font.Bold = True
-            lrng.Cells(77, 5 + ii).HorizontalAlignment = -4108
+            lrng.Cells(77, 5 + ii).HorizontalAlignment = Excel.Constants.xlCenter
             lrng.Cells(77, 5 + ii).ShrinkToFit = True
         Next
 
