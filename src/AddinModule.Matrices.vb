@@ -19,7 +19,6 @@ Partial Public Class AddinModule
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim m As Integer
 
         ' Full bending stiffness at both ends. Example: EI = 1000 and L = 2 give 12EI/L^3 = 1500,
         ' 6EI/L^2 = 1500, 4EI/L = 2000 and 2EI/L = 1000.

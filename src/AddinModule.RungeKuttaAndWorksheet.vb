@@ -26,17 +26,14 @@ Partial Public Class AddinModule
         'explicit time step from the acceleration time history table
         'i.e if the time step of the acceleration is 0.01, then we set del=0.01 high accuracy
         Dim k1 As Double, k2 As Double, k3 As Double, k4 As Double
-        Dim k5 As Double, k6 As Double, k7 As Double, k8 As Double
-        Dim SF1 As Double, SF2 As Double, SF3 As Double, SF4 As Double
-        Dim SF5 As Double, SF6 As Double, SF7 As Double, SF8 As Double
-        Dim DS1 As Double, DS2 As Double, DS3 As Double, DS4 As Double
-        Dim VS1 As Double, VS2 As Double, VS3 As Double, VS4 As Double
+        Dim DS4 As Double
+        Dim VS3 As Double, VS4 As Double
         Dim Y0 As Double, Y1 As Double, Y2 As Double, Y3 As Double
         Dim Y4 As Double, Y5 As Double, Y6 As Double, Y7 As Double
         Dim Y8 As Double, Y9 As Double, Y10 As Double, Y11 As Double
         Dim time As Double, h As Double
         Dim x As Long
-        Dim DofCount As Integer, i As Integer, j As Integer
+        Dim DofCount As Integer, i As Integer
         h = delt
         DofCount = NumberofDOF
 
@@ -136,7 +133,7 @@ Partial Public Class AddinModule
     Private Sub ClearCharts()
         'This subroutine removes all the active charts from the currently selected worksheet
 
-        Dim TestCell As Excel.Range, WSName As String
+        Dim WSName As String
         Dim CurrentWSheet As Excel.Worksheet = ExcelApp.ActiveSheet
 
         WSName = CurrentWSheet.Name
