@@ -14,7 +14,7 @@ Partial Public Class AddinModule
         Dim Invert As Object = New Object(CInt(nArraySize), CInt(nArraySize)) {}
         Dim m As Integer, Iterations As Integer, tolerance As Double, Residual As Double, DominantEigenvalue As Double, g As Double, h As Integer, p As Integer, i As Integer
         Dim MatA(,) As Double, VectorC(,) As Double, TT(,) As Double, KK(,) As Double, ik(,) As Double, U() As Double
-        Dim t As Integer, s As Double, wr As Double, Denom As Double
+        Dim t As Integer, s As Double, SignedMax As Double, Denom As Double
         Call InverseMatrix1(nArraySize, StiffnessArray, Invert)
         tolerance = 1.0E-04
         m = CInt(nArraySize)
@@ -57,13 +57,13 @@ Partial Public Class AddinModule
             For p = 1 To m
                 If g < Math.Abs(U(p)) Then
                     g = Math.Abs(U(p))
-                    wr = U(p)
+                    SignedMax = U(p)
                 End If
             Next p
             For p = 1 To m
                 ' Dividing by the signed largest entry makes that entry +1. This fixes the sign of
                 ' the shape, so successive vectors can be compared in the residual.
-                U(p) = U(p) / wr
+                U(p) = U(p) / SignedMax
             Next p
             ' No residual on the first pass, so at least two passes are always made.
             If Iterations > 0 Then
@@ -232,7 +232,7 @@ Partial Public Class AddinModule
         Frequency(k1) = 1 / (2 * 3.14159) * (1 / DominantEigenvalue) ^ 0.5
         'number of modes 2 only
         If NumberofModes = 2 Then Exit Sub
-        Dim U1(m, 1), U1T(1, m), a9(m, m), BK(m, m) As Double
+        Dim U1(m, 1), U1T(1, m), SweepMat(m, m), SweptVectorC(m, m) As Double
         ' matrices to be used with bi which is a column vector start k for k=3 then increment 
         ' continue for all modes 
         While k1 <> NumberofModes
@@ -260,10 +260,10 @@ Partial Public Class AddinModule
                 Next h
             Next p
 
-            ReDim a9(m, m)
+            ReDim SweepMat(m, m)
             For p = 1 To m
                 For h = 1 To m
-                    a9(p, h) = TT(p, h) * MassArray(h, h)
+                    SweepMat(p, h) = TT(p, h) * MassArray(h, h)
                 Next h
             Next p
 
@@ -288,24 +288,24 @@ Partial Public Class AddinModule
 
             For p = 1 To m
                 For h = 1 To m
-                    a9(p, h) = a9(p, h) / Denom
+                    SweepMat(p, h) = SweepMat(p, h) / Denom
                 Next h
             Next p
 
 
             For p = 1 To m
                 For h = 1 To m
-                    If p = h Then a9(p, h) = 1 - a9(p, h)
-                    If p <> h Then a9(p, h) = -(1) * a9(p, h)
+                    If p = h Then SweepMat(p, h) = 1 - SweepMat(p, h)
+                    If p <> h Then SweepMat(p, h) = -(1) * SweepMat(p, h)
                 Next h
             Next p
 
-            ReDim BK(m, m)
+            ReDim SweptVectorC(m, m)
 
             For p = 1 To m
                 For h = 1 To m
                     For i = 1 To m
-                        BK(p, h) = BK(p, h) + VectorC(p, i) * a9(i, h)
+                        SweptVectorC(p, h) = SweptVectorC(p, h) + VectorC(p, i) * SweepMat(i, h)
                     Next i
                 Next h
             Next p
@@ -315,7 +315,7 @@ Partial Public Class AddinModule
                     ' VectorC is overwritten with VectorC * S. It therefore accumulates the sweeps
                     ' for every mode found so far, and the iteration below converges to the next
                     ' higher mode.
-                    VectorC(p, h) = BK(p, h)
+                    VectorC(p, h) = SweptVectorC(p, h)
                 Next h
             Next p
 
