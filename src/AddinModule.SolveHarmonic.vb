@@ -181,11 +181,11 @@ Partial Public Class AddinModule
 
         ' As in the time-history solve, Resume Next skips charts that are not present.
         On Error Resume Next
-        For Each Title In New String() {"X-Deflection 2D Frame", "Y-Deflection 2D Frame", "Total Deflection 2D Frame", "Moment 2D Frame", "Shear 2D Frame", _
-                                      "Axial Force 2D Frame", "(+) Side Stress 2D Frame", "(-) Side Stress 2D Frame", "Animated 2D Frame Deflections", _
-                                      "2D Frame X Deflections", "2D Frame Y Deflections", "2D Frame Total Deflections", "2D Frame Moment", "2D Frame Shear", _
-                                      "2D Frame Axial", "2D Frame Top Stress", "2D Frame Bottom Stress"}
-            Ws.ChartObjects(Title).Delete()
+        For Each ChartName As String In New String() {"X-Deflection 2D Frame", "Y-Deflection 2D Frame", "Total Deflection 2D Frame", "Moment 2D Frame", "Shear 2D Frame", _
+                                                    "Axial Force 2D Frame", "(+) Side Stress 2D Frame", "(-) Side Stress 2D Frame", "Animated 2D Frame Deflections", _
+                                                    "2D Frame X Deflections", "2D Frame Y Deflections", "2D Frame Total Deflections", "2D Frame Moment", "2D Frame Shear", _
+                                                    "2D Frame Axial", "2D Frame Top Stress", "2D Frame Bottom Stress"}
+            Ws.ChartObjects(ChartName).Delete()
         Next
         On Error GoTo Errhandler
         Title = "2D Frame"
