@@ -515,9 +515,9 @@ Partial Public Class AddinModule
                 .Transparency = 0
             End With
 
-            ' -4108 is Excel's centre position, so the labels sit on the points. Their white fill
+            ' Centred, the labels sit on the points. Their white fill
             ' hides the line under them.
-            ch.SeriesCollection(i).DataLabels.Position = -4108
+            ch.SeriesCollection(i).DataLabels.Position = Excel.XlDataLabelPosition.xlLabelPositionCenter
 
             ' Node-number labels at both ends get a yellow fill so they stand apart from the white
             ' member-number label.
