@@ -45,9 +45,9 @@ Partial Public Class AddinModule
 		Dim AMOT() As Double
 		Dim AIOT() As Double
 		Dim EIOT() As Double
-		Dim VICED() As Double
-		Dim VJCED() As Double
-		Dim MIJ() As Double
+		Dim Area() As Double
+		Dim Density() As Double
+		Dim DistributedLoad() As Double
 		Dim LoadAI() As Double
 		Dim LoadAJ() As Double
 		Dim LoadBI() As Double
@@ -289,9 +289,9 @@ Partial Public Class AddinModule
 		ReDim LoadBI(NumBeams)
 		ReDim LoadBJ(NumBeams)
 		ReDim EIOT(NumBeams)
-		ReDim VICED(NumBeams)
-		ReDim VJCED(NumBeams)
-		ReDim MIJ(NumBeams)
+		ReDim Area(NumBeams)
+		ReDim Density(NumBeams)
+		ReDim DistributedLoad(NumBeams)
 		ReDim RY(NumBeams)
 		ReDim PZ(NumBeams)
 		ReDim AMOT(NumBeams)
@@ -351,14 +351,14 @@ Partial Public Class AddinModule
 
 			' Example: E = 30000000 and I = 2 give EI = 60000000.
 			EIOT(i) = AMOT(i) * AIOT(i)
-			VICED(i) = ActiveRange.Cells(5 + i, 9).Value
+			Area(i) = ActiveRange.Cells(5 + i, 9).Value
 			If i > 1 Then
-				If VICED(i) = 0.0# Then VICED(i) = VICED(i - 1)
+				If Area(i) = 0.0# Then Area(i) = Area(i - 1)
 			End If
 
-			VJCED(i) = ActiveRange.Cells(5 + i, 10).Value
-			' A nonzero MIJ is what triggers the quarter-point markers drawn near the end.
-			MIJ(i) = VICED(i) * VJCED(i)
+			Density(i) = ActiveRange.Cells(5 + i, 10).Value
+			' A nonzero DistributedLoad is what triggers the quarter-point markers drawn near the end.
+			DistributedLoad(i) = Area(i) * Density(i)
 		Next
 
 		' These feed the line-weight bands for beams. Example: EIs of 30, 60 and 90 million give a
@@ -1512,7 +1512,7 @@ Partial Public Class AddinModule
 		ReDim TheXArray(0)
 		ReDim TheYArray(0)
 		For i = 1 To NumBeams
-			If MIJ(i) <> 0.0# Then
+			If DistributedLoad(i) <> 0.0# Then
 				' Quarter points: an element from (0, 0) to (8, 0) gets markers at x = 2, 4 and 6.
 				' Each marker is its own series, so CntU counts markers, three per element.
 				Liiln = (Nodeix0(NodeJ(i)) - Nodeix0(NodeI(i))) / 4.0#
