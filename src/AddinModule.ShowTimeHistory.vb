@@ -42,9 +42,9 @@ Partial Public Class AddinModule
 		Dim VJST() As Double
 		Dim RY() As Double
 		Dim PZ() As Double
-		Dim AMOT() As Double
-		Dim AIOT() As Double
-		Dim EIOT() As Double
+		Dim Modulus() As Double
+		Dim Inertia() As Double
+		Dim EI() As Double
 		Dim Area() As Double
 		Dim Density() As Double
 		Dim DistributedLoad() As Double
@@ -288,14 +288,14 @@ Partial Public Class AddinModule
 		ReDim LoadAJ(NumBeams)
 		ReDim LoadBI(NumBeams)
 		ReDim LoadBJ(NumBeams)
-		ReDim EIOT(NumBeams)
+		ReDim EI(NumBeams)
 		ReDim Area(NumBeams)
 		ReDim Density(NumBeams)
 		ReDim DistributedLoad(NumBeams)
 		ReDim RY(NumBeams)
 		ReDim PZ(NumBeams)
-		ReDim AMOT(NumBeams)
-		ReDim AIOT(NumBeams)
+		ReDim Modulus(NumBeams)
+		ReDim Inertia(NumBeams)
 		Count = 0
 
 		' get node locations
@@ -324,33 +324,33 @@ Partial Public Class AddinModule
 			End If
 
 			' get modulus
-			AMOT(i) = ActiveRange.Cells(5 + i, 7).Value
-			' Every beam's modulus is forced to 30000000, both in AMOT and in column G of the
+			Modulus(i) = ActiveRange.Cells(5 + i, 7).Value
+			' Every beam's modulus is forced to 30000000, both in Modulus and in column G of the
 			' sheet. EI then differs between beams only through I.
-			If AMOT(i) <> 30000000.0# Then
+			If Modulus(i) <> 30000000.0# Then
 				ActiveRange.Cells(5 + i, 7).Value = 30000000
-				AMOT(i) = 30000000.0#
+				Modulus(i) = 30000000.0#
 			End If
 			If i > 1 Then
-				If AMOT(i) = 0.0# Then AMOT(i) = AMOT(i - 1)
+				If Modulus(i) = 0.0# Then Modulus(i) = Modulus(i - 1)
 			End If
 
 			' get moment of inertia
-			AIOT(i) = ActiveRange.Cells(5 + i, 8).Value
-			If AIOT(i) < 1.0# Then
+			Inertia(i) = ActiveRange.Cells(5 + i, 8).Value
+			If Inertia(i) < 1.0# Then
 				ActiveRange.Cells(5 + i, 8).Value = 1
-				AIOT(i) = 1.0#
+				Inertia(i) = 1.0#
 			End If
-			If AIOT(i) > 10.0# Then
+			If Inertia(i) > 10.0# Then
 				ActiveRange.Cells(5 + i, 8).Value = 10
-				AIOT(i) = 10.0#
+				Inertia(i) = 10.0#
 			End If
 			If i > 1 Then
-				If AIOT(i) = 0.0# Then AIOT(i) = AIOT(i - 1)
+				If Inertia(i) = 0.0# Then Inertia(i) = Inertia(i - 1)
 			End If
 
 			' Example: E = 30000000 and I = 2 give EI = 60000000.
-			EIOT(i) = AMOT(i) * AIOT(i)
+			EI(i) = Modulus(i) * Inertia(i)
 			Area(i) = ActiveRange.Cells(5 + i, 9).Value
 			If i > 1 Then
 				If Area(i) = 0.0# Then Area(i) = Area(i - 1)
@@ -363,15 +363,15 @@ Partial Public Class AddinModule
 
 		' These feed the line-weight bands for beams. Example: EIs of 30, 60 and 90 million give a
 		' mean of 60 million, a lower cut of (60 + 30) / 2 = 45 million and an upper cut of (60 +
-		' 90) / 2 = 75 million, so the beams draw at 1, 3 and 5 points. With no beams, EIOT(1) is
+		' 90) / 2 = 75 million, so the beams draw at 1, 3 and 5 points. With no beams, EI(1) is
 		' out of range and the error goes to L1.
-		MaxEI = EIOT(1)
-		MinEI = EIOT(1)
+		MaxEI = EI(1)
+		MinEI = EI(1)
 		AvgEI = 0.0#
 		For i = 1 To NumBeams
-			If MaxEI < EIOT(i) Then MaxEI = EIOT(i)
-			If MinEI > EIOT(i) Then MinEI = EIOT(i)
-			AvgEI = AvgEI + EIOT(i)
+			If MaxEI < EI(i) Then MaxEI = EI(i)
+			If MinEI > EI(i) Then MinEI = EI(i)
+			AvgEI = AvgEI + EI(i)
 		Next
 		AvgEI = AvgEI / NumBeams
 
@@ -551,15 +551,15 @@ Partial Public Class AddinModule
 			TheChart.ChartType = Excel.XlChartType.xlXYScatterLinesNoMarkers
 
 			'adjust lineweight based on relative EI
-			If EIOT(i) < (AvgEI + MinEI) / 2.0# Then
+			If EI(i) < (AvgEI + MinEI) / 2.0# Then
 				'less than average - lowest
 				TheChart.SeriesCollection(i).Format.Line.Weight = 1.0F
 			End If
-			If EIOT(i) >= (AvgEI + MinEI) / 2.0# And EIOT(i) <= (AvgEI + MaxEI) / 2.0# Then
+			If EI(i) >= (AvgEI + MinEI) / 2.0# And EI(i) <= (AvgEI + MaxEI) / 2.0# Then
 				'between the average and maximum - medium
 				TheChart.SeriesCollection(i).Format.Line.Weight = 3.0F
 			End If
-			If EIOT(i) > (AvgEI + MaxEI) / 2.0# Then
+			If EI(i) > (AvgEI + MaxEI) / 2.0# Then
 				'greater than average - large
 				TheChart.SeriesCollection(i).Format.Line.Weight = 5.0F
 			End If
