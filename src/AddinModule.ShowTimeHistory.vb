@@ -38,8 +38,8 @@ Partial Public Class AddinModule
 		Dim NodeI() As Integer
 		Dim NodeJ() As Integer
 		Dim ElementLength() As Double
-		Dim VIST() As Double
-		Dim VJST() As Double
+		Dim DeltaX() As Double
+		Dim DeltaY() As Double
 		Dim RY() As Double
 		Dim PZ() As Double
 		Dim Modulus() As Double
@@ -282,8 +282,8 @@ Partial Public Class AddinModule
 		ReDim NodeI(NumBeams)
 		ReDim NodeJ(NumBeams)
 		ReDim ElementLength(NumBeams)
-		ReDim VIST(NumBeams)
-		ReDim VJST(NumBeams)
+		ReDim DeltaX(NumBeams)
+		ReDim DeltaY(NumBeams)
 		ReDim LoadAI(NumBeams)
 		ReDim LoadAJ(NumBeams)
 		ReDim LoadBI(NumBeams)
@@ -397,10 +397,10 @@ Partial Public Class AddinModule
 			End If
 
 			'Determine node to node vectors
-			VIST(i) = Math.Abs(Nodeix0(NodeJ(i)) - Nodeix0(NodeI(i)))
-			VJST(i) = Math.Abs(Nodeiy0(NodeJ(i)) - Nodeiy0(NodeI(i)))
-			' Example: i at (0, 0) and j at (3, 4) give VIST = 3, VJST = 4 and a length of 5.
-			ElementLength(i) = (VIST(i) ^ 2 + VJST(i) ^ 2) ^ 0.5
+			DeltaX(i) = Math.Abs(Nodeix0(NodeJ(i)) - Nodeix0(NodeI(i)))
+			DeltaY(i) = Math.Abs(Nodeiy0(NodeJ(i)) - Nodeiy0(NodeI(i)))
+			' Example: i at (0, 0) and j at (3, 4) give DeltaX = 3, DeltaY = 4 and a length of 5.
+			ElementLength(i) = (DeltaX(i) ^ 2 + DeltaY(i) ^ 2) ^ 0.5
 			If ElementLength(i) <= 0.0# Then
 				MsgBox("element length must be > 0")
 				GoTo Err1
@@ -418,8 +418,8 @@ Partial Public Class AddinModule
 			' and j gives -0.6 and -0.8. The hinge markers use them to step along the element.
 			If Nodeix0(NodeJ(i)) > Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) > Nodeiy0(NodeI(i)) Then
-					RY(i) = VIST(i) / ElementLength(i)
-					PZ(i) = VJST(i) / ElementLength(i)
+					RY(i) = DeltaX(i) / ElementLength(i)
+					PZ(i) = DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) = Nodeix0(NodeI(i)) Then
@@ -430,8 +430,8 @@ Partial Public Class AddinModule
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) > Nodeiy0(NodeI(i)) Then
-					RY(i) = -1.0# * VIST(i) / ElementLength(i)
-					PZ(i) = VJST(i) / ElementLength(i)
+					RY(i) = -1.0# * DeltaX(i) / ElementLength(i)
+					PZ(i) = DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
@@ -442,8 +442,8 @@ Partial Public Class AddinModule
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) < Nodeiy0(NodeI(i)) Then
-					RY(i) = -1.0# * VIST(i) / ElementLength(i)
-					PZ(i) = -1.0# * VJST(i) / ElementLength(i)
+					RY(i) = -1.0# * DeltaX(i) / ElementLength(i)
+					PZ(i) = -1.0# * DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) = Nodeix0(NodeI(i)) Then
@@ -454,8 +454,8 @@ Partial Public Class AddinModule
 			End If
 			If Nodeix0(NodeJ(i)) > Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) < Nodeiy0(NodeI(i)) Then
-					RY(i) = VIST(i) / ElementLength(i)
-					PZ(i) = -1.0# * VJST(i) / ElementLength(i)
+					RY(i) = DeltaX(i) / ElementLength(i)
+					PZ(i) = -1.0# * DeltaY(i) / ElementLength(i)
 				End If
 			End If
 		Next
