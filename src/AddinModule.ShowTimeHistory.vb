@@ -40,8 +40,8 @@ Partial Public Class AddinModule
 		Dim ElementLength() As Double
 		Dim DeltaX() As Double
 		Dim DeltaY() As Double
-		Dim RY() As Double
-		Dim PZ() As Double
+		Dim CosX() As Double
+		Dim CosY() As Double
 		Dim Modulus() As Double
 		Dim Inertia() As Double
 		Dim EI() As Double
@@ -292,8 +292,8 @@ Partial Public Class AddinModule
 		ReDim Area(NumBeams)
 		ReDim Density(NumBeams)
 		ReDim DistributedLoad(NumBeams)
-		ReDim RY(NumBeams)
-		ReDim PZ(NumBeams)
+		ReDim CosX(NumBeams)
+		ReDim CosY(NumBeams)
 		ReDim Modulus(NumBeams)
 		ReDim Inertia(NumBeams)
 		Count = 0
@@ -409,53 +409,53 @@ Partial Public Class AddinModule
 			'direction cosines for each quadrant
 			If Nodeix0(NodeJ(i)) > Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) = Nodeiy0(NodeI(i)) Then
-					RY(i) = 1.0#
-					PZ(i) = 0.0#
+					CosX(i) = 1.0#
+					CosY(i) = 0.0#
 				End If
 			End If
-			' Across the eight cases, RY is the signed x offset from i to j over the length and PZ
-			' is the signed y offset. For the example above RY = 0.6 and PZ = 0.8, and swapping i
+			' Across the eight cases, CosX is the signed x offset from i to j over the length and CosY
+			' is the signed y offset. For the example above CosX = 0.6 and CosY = 0.8, and swapping i
 			' and j gives -0.6 and -0.8. The hinge markers use them to step along the element.
 			If Nodeix0(NodeJ(i)) > Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) > Nodeiy0(NodeI(i)) Then
-					RY(i) = DeltaX(i) / ElementLength(i)
-					PZ(i) = DeltaY(i) / ElementLength(i)
+					CosX(i) = DeltaX(i) / ElementLength(i)
+					CosY(i) = DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) = Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) > Nodeiy0(NodeI(i)) Then
-					RY(i) = 0.0#
-					PZ(i) = 1.0#
+					CosX(i) = 0.0#
+					CosY(i) = 1.0#
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) > Nodeiy0(NodeI(i)) Then
-					RY(i) = -1.0# * DeltaX(i) / ElementLength(i)
-					PZ(i) = DeltaY(i) / ElementLength(i)
+					CosX(i) = -1.0# * DeltaX(i) / ElementLength(i)
+					CosY(i) = DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) = Nodeiy0(NodeI(i)) Then
-					RY(i) = -1.0#
-					PZ(i) = 0.0#
+					CosX(i) = -1.0#
+					CosY(i) = 0.0#
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) < Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) < Nodeiy0(NodeI(i)) Then
-					RY(i) = -1.0# * DeltaX(i) / ElementLength(i)
-					PZ(i) = -1.0# * DeltaY(i) / ElementLength(i)
+					CosX(i) = -1.0# * DeltaX(i) / ElementLength(i)
+					CosY(i) = -1.0# * DeltaY(i) / ElementLength(i)
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) = Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) < Nodeiy0(NodeI(i)) Then
-					RY(i) = 0.0#
-					PZ(i) = -1.0#
+					CosX(i) = 0.0#
+					CosY(i) = -1.0#
 				End If
 			End If
 			If Nodeix0(NodeJ(i)) > Nodeix0(NodeI(i)) Then
 				If Nodeiy0(NodeJ(i)) < Nodeiy0(NodeI(i)) Then
-					RY(i) = DeltaX(i) / ElementLength(i)
-					PZ(i) = -1.0# * DeltaY(i) / ElementLength(i)
+					CosX(i) = DeltaX(i) / ElementLength(i)
+					CosY(i) = -1.0# * DeltaY(i) / ElementLength(i)
 				End If
 			End If
 		Next
@@ -1458,8 +1458,8 @@ Partial Public Class AddinModule
 			If ActiveRange.Cells(5 + i, 4).Value = 1 Then
 				CntHi = CntHi + 1
 				'offset of the hinge marker from the node along the element
-				Liiln = 0.04 * ModelWidth * RY(i)
-				Liinc = 0.04 * ModelWidth * PZ(i)
+				Liiln = 0.04 * ModelWidth * CosX(i)
+				Liinc = 0.04 * ModelWidth * CosY(i)
 				' The marker sits 0.04 * ModelWidth along the element from the node, and on the
 				' node itself when the element is shorter than that. Example: ModelWidth = 20 on a
 				' horizontal element from left i to right j puts it 0.8 to the right of node i.
@@ -1487,8 +1487,8 @@ Partial Public Class AddinModule
 		For i = 1 To NumBeams
 			If ActiveRange.Cells(5 + i, 6).Value = 1 Then
 				CntHj = CntHj + 1
-				Liiln = 0.04 * ModelWidth * RY(i)
-				Liinc = 0.04 * ModelWidth * PZ(i)
+				Liiln = 0.04 * ModelWidth * CosX(i)
+				Liinc = 0.04 * ModelWidth * CosY(i)
 				If ElementLength(i) < (Liiln ^ 2 + Liinc ^ 2) ^ 0.5 Then
 					Liiln = 0.0#
 					Liinc = 0.0#
