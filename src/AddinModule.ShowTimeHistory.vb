@@ -24,8 +24,8 @@ Partial Public Class AddinModule
 		' or an index past a node array, jumps to L1 and shows "Input Error".
 		On Error GoTo L1
 		Dim LonB As Double
-		Dim Liiln As Double
-		Dim Liinc As Double
+		Dim OffsetX As Double
+		Dim OffsetY As Double
 		Dim i As Integer
 		Dim j As Integer
 		Dim Count As Integer
@@ -1458,17 +1458,17 @@ Partial Public Class AddinModule
 			If ActiveRange.Cells(5 + i, 4).Value = 1 Then
 				CntHi = CntHi + 1
 				'offset of the hinge marker from the node along the element
-				Liiln = 0.04 * ModelWidth * CosX(i)
-				Liinc = 0.04 * ModelWidth * CosY(i)
+				OffsetX = 0.04 * ModelWidth * CosX(i)
+				OffsetY = 0.04 * ModelWidth * CosY(i)
 				' The marker sits 0.04 * ModelWidth along the element from the node, and on the
 				' node itself when the element is shorter than that. Example: ModelWidth = 20 on a
 				' horizontal element from left i to right j puts it 0.8 to the right of node i.
-				If ElementLength(i) < (Liiln ^ 2 + Liinc ^ 2) ^ 0.5 Then
-					Liiln = 0.0#
-					Liinc = 0.0#
+				If ElementLength(i) < (OffsetX ^ 2 + OffsetY ^ 2) ^ 0.5 Then
+					OffsetX = 0.0#
+					OffsetY = 0.0#
 				End If
-				TheYArray(0) = Nodeiy0(ActiveRange.Cells(5 + i, 3).Value) + Liinc
-				TheXArray(0) = Nodeix0(ActiveRange.Cells(5 + i, 3).Value) + Liiln
+				TheYArray(0) = Nodeiy0(ActiveRange.Cells(5 + i, 3).Value) + OffsetY
+				TheXArray(0) = Nodeix0(ActiveRange.Cells(5 + i, 3).Value) + OffsetX
 				TheChart.SeriesCollection().NewSeries()
 				TheChart.SeriesCollection(CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).XValues = TheXArray
 				TheChart.SeriesCollection(CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).Values = TheYArray
@@ -1487,16 +1487,16 @@ Partial Public Class AddinModule
 		For i = 1 To NumBeams
 			If ActiveRange.Cells(5 + i, 6).Value = 1 Then
 				CntHj = CntHj + 1
-				Liiln = 0.04 * ModelWidth * CosX(i)
-				Liinc = 0.04 * ModelWidth * CosY(i)
-				If ElementLength(i) < (Liiln ^ 2 + Liinc ^ 2) ^ 0.5 Then
-					Liiln = 0.0#
-					Liinc = 0.0#
+				OffsetX = 0.04 * ModelWidth * CosX(i)
+				OffsetY = 0.04 * ModelWidth * CosY(i)
+				If ElementLength(i) < (OffsetX ^ 2 + OffsetY ^ 2) ^ 0.5 Then
+					OffsetX = 0.0#
+					OffsetY = 0.0#
 				End If
 				' The offset is subtracted at node j, so the marker moves back along the element
 				' toward node i.
-				TheYArray(0) = Nodeiy0(ActiveRange.Cells(5 + i, 5).Value) - Liinc
-				TheXArray(0) = Nodeix0(ActiveRange.Cells(5 + i, 5).Value) - Liiln
+				TheYArray(0) = Nodeiy0(ActiveRange.Cells(5 + i, 5).Value) - OffsetY
+				TheXArray(0) = Nodeix0(ActiveRange.Cells(5 + i, 5).Value) - OffsetX
 				TheChart.SeriesCollection().NewSeries()
 				TheChart.SeriesCollection(CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).XValues = TheXArray
 				TheChart.SeriesCollection(CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).Values = TheYArray
@@ -1515,12 +1515,12 @@ Partial Public Class AddinModule
 			If DistributedLoad(i) <> 0.0# Then
 				' Quarter points: an element from (0, 0) to (8, 0) gets markers at x = 2, 4 and 6.
 				' Each marker is its own series, so CntU counts markers, three per element.
-				Liiln = (Nodeix0(NodeJ(i)) - Nodeix0(NodeI(i))) / 4.0#
-				Liinc = (Nodeiy0(NodeJ(i)) - Nodeiy0(NodeI(i))) / 4.0#
+				OffsetX = (Nodeix0(NodeJ(i)) - Nodeix0(NodeI(i))) / 4.0#
+				OffsetY = (Nodeiy0(NodeJ(i)) - Nodeiy0(NodeI(i))) / 4.0#
 				For j = 1 To 3
 					CntU = CntU + 1
-					TheYArray(0) = Nodeiy0(NodeI(i)) + j * Liinc
-					TheXArray(0) = Nodeix0(NodeI(i)) + j * Liiln
+					TheYArray(0) = Nodeiy0(NodeI(i)) + j * OffsetY
+					TheXArray(0) = Nodeix0(NodeI(i)) + j * OffsetX
 					TheChart.SeriesCollection().NewSeries()
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).XValues = TheXArray
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).Values = TheYArray
