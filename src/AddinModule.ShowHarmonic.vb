@@ -18,7 +18,7 @@ Partial Public Class AddinModule
 		Dim SizeA, HeadA, SizeB As Double
 		
 		On Error GoTo ErrorHandler
-		Dim AR() As Double
+		Dim Area() As Double
 		Dim AverageEI, AverageSpring, AverageMoment As Double
 		Dim CategoryAxis, ValueAxis As Excel.Axis
 		Dim GotoColumn As Integer
@@ -26,7 +26,7 @@ Partial Public Class AddinModule
 		Dim Px(), Py(), ConcentratedWeight(), CosX() As Double
 		Dim PxCount, PyCount, PressureCount, Counter, SpringRCount, SpringXCount, SpringYCount, MzCount, HingeICount, HingeJCount, DRCount, WeightCount, LoadXCount, LoadYCount, DXCount, DYCount As Integer
 		Dim HeadB, OffsetX, OffsetY As Double
-		Dim AxialLoad(), Alpha(), NodeDR(), NodeDX(), NodeDY(), EI(), I1(), E() As Double
+		Dim DistributedLoad(), Density(), NodeDR(), NodeDX(), NodeDY(), EI(), I1(), E() As Double
 		Dim NodeI(), NodeJ() As Integer
 		Dim LoadXJ(), LoadYJ() As Double
 		Dim i, n As Integer
@@ -179,9 +179,9 @@ Partial Public Class AddinModule
 		ReDim LoadYI(NumberOfElements)
 		ReDim LoadYJ(NumberOfElements)
 		ReDim EI(NumberOfElements)
-		ReDim AR(NumberOfElements)
-		ReDim Alpha(NumberOfElements)
-		ReDim AxialLoad(NumberOfElements)
+		ReDim Area(NumberOfElements)
+		ReDim Density(NumberOfElements)
+		ReDim DistributedLoad(NumberOfElements)
 		ReDim CosX(NumberOfElements)
 		ReDim CosY(NumberOfElements)
 		ReDim E(NumberOfElements)
@@ -201,7 +201,7 @@ Partial Public Class AddinModule
 		For i = 1 To NumberOfElements
 			
 			' Element table, row 5+i: B label, C node i, D hinge-at-i flag, E node j, F hinge-at-j
-			' flag, G E, H I, I AR, J Alpha.
+			' flag, G E, H I, I Area, J Density.
 			NodeI(i) = CellRange.Cells(5 + i, 3).Value
 			' Node numbers index NodeX and NodeY directly, so they must lie in 1..NumberOfNodes.
 			' The upper bound is checked here and the lower bound in the next element loop, before
@@ -247,15 +247,15 @@ Partial Public Class AddinModule
 			End If
 			EI(i) = E(i) * I1(i)
 			
-			AR(i) = CellRange.Cells(5 + i, 9).Value
+			Area(i) = CellRange.Cells(5 + i, 9).Value
 			If i > 1 Then
-				If AR(i) = 0 Then AR(i) = AR(i - 1)
+				If Area(i) = 0 Then Area(i) = Area(i - 1)
 			End If
 			
-			Alpha(i) = CellRange.Cells(5 + i, 10).Value
-			' AxialLoad only decides below whether pressure markers are drawn. It does not affect
+			Density(i) = CellRange.Cells(5 + i, 10).Value
+			' DistributedLoad only decides below whether pressure markers are drawn. It does not affect
 			' their size.
-			AxialLoad(i) = AR(i) * Alpha(i)
+			DistributedLoad(i) = Area(i) * Density(i)
 			
 		Next 
 		
@@ -1479,10 +1479,10 @@ Partial Public Class AddinModule
 		ReDim ChartX(0)
 		ReDim ChartY(0)
 		For i = 1 To NumberOfElements
-			' Elements whose AR times Alpha is non-zero get three markers at their quarter points,
+			' Elements whose Area times Density is non-zero get three markers at their quarter points,
 			' each marker as its own series. Example: i at (0,0) and j at (8,4) give markers at
 			' (2,1), (4,2) and (6,3).
-			If AxialLoad(i) <> 0 Then
+			If DistributedLoad(i) <> 0 Then
 				OffsetX = (NodeX(NodeJ(i)) - NodeX(NodeI(i))) / 4
 				OffsetY = (NodeY(NodeJ(i)) - NodeY(NodeI(i))) / 4
 				For n = 1 To 3
