@@ -26,7 +26,7 @@ Partial Public Class AddinModule
 		Dim Px(), Py(), ConcentratedWeight(), CosX() As Double
 		Dim PxCount, PyCount, PressureCount, Counter, SpringRCount, SpringXCount, SpringYCount, MzCount, HingeICount, HingeJCount, DRCount, WeightCount, LoadXCount, LoadYCount, DXCount, DYCount As Integer
 		Dim HeadB, OffsetX, OffsetY As Double
-		Dim DistributedLoad(), Density(), NodeDR(), NodeDX(), NodeDY(), EI(), I1(), E() As Double
+		Dim DistributedLoad(), Density(), NodeDR(), NodeDX(), NodeDY(), EI(), Inertia(), E() As Double
 		Dim NodeI(), NodeJ() As Integer
 		Dim LoadXJ(), LoadYJ() As Double
 		Dim i, n As Integer
@@ -185,7 +185,7 @@ Partial Public Class AddinModule
 		ReDim CosX(NumberOfElements)
 		ReDim CosY(NumberOfElements)
 		ReDim E(NumberOfElements)
-		ReDim I1(NumberOfElements)
+		ReDim Inertia(NumberOfElements)
 		
 		'extract node information from sheet
 		Counter = 0
@@ -233,19 +233,19 @@ Partial Public Class AddinModule
 				If E(i) = 0 Then E(i) = E(i - 1)
 			End If
 			
-			I1(i) = CellRange.Cells(5 + i, 8).Value
-			If I1(i) < 1 Then
+			Inertia(i) = CellRange.Cells(5 + i, 8).Value
+			If Inertia(i) < 1 Then
 				CellRange.Cells(5 + i, 8).Value = 1
-				I1(i) = 1
+				Inertia(i) = 1
 			End If
-			If I1(i) > 10 Then
+			If Inertia(i) > 10 Then
 				CellRange.Cells(5 + i, 8).Value = 10
-				I1(i) = 10
+				Inertia(i) = 10
 			End If
 			If i > 1 Then
-				If I1(i) = 0 Then I1(i) = I1(i - 1)
+				If Inertia(i) = 0 Then Inertia(i) = Inertia(i - 1)
 			End If
-			EI(i) = E(i) * I1(i)
+			EI(i) = E(i) * Inertia(i)
 			
 			Area(i) = CellRange.Cells(5 + i, 9).Value
 			If i > 1 Then
