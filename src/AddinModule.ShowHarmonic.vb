@@ -30,7 +30,7 @@ Partial Public Class AddinModule
 		Dim NodeI(), NodeJ() As Integer
 		Dim LoadXJ(), LoadYJ() As Double
 		Dim i, n As Integer
-		Dim CHL As Double
+		Dim ChartLeft As Double
 		Dim ElementLength(), DeltaX(), DeltaY() As Double
 		Dim MaxNodeForce, MaxPx, MaxPy, MaxWeight, MaxEI, MaxSpring, PlotSize, MaxMoment, MaxElementLoad, MaxLoadX, MaxLoadY, xmax, ymax, MinEI, MinSpring, MinMoment, xmin, ymin As Double
 		Dim Mz() As Double
@@ -435,14 +435,14 @@ Partial Public Class AddinModule
 				cHeight = 150
 			End If
 		End If
-		CHL = 0
+		ChartLeft = 0
 		
 		' Add 17 columns of width
 		For i = 1 To 17
-			CHL = CHL + CellRange(1, i).Width
+			ChartLeft = ChartLeft + CellRange(1, i).Width
 		Next 
 		
-		ChartObject = chartobjects.Add(CHL, 25, cWidth, cHeight)
+		ChartObject = chartobjects.Add(ChartLeft, 25, cWidth, cHeight)
 		Chart = ChartObject.Chart
 		With Chart
 			.Parent.Name = "2D Frame Model"
