@@ -499,7 +499,7 @@ Partial Public Class AddinModule
 			End With
 			' xlCenter places each label on its point. The end labels are then refilled yellow to
 			' set node numbers apart from the white element label.
-			Chart.SeriesCollection(i).DataLabels.Position = -4108
+			Chart.SeriesCollection(i).DataLabels.Position = Excel.XlDataLabelPosition.xlLabelPositionCenter
 			Chart.SeriesCollection(i).DataLabels(1).Format.Fill.Forecolor.RGB = RGB(255, 255, 0)
 			Chart.SeriesCollection(i).DataLabels(3).Format.Fill.Forecolor.RGB = RGB(255, 255, 0)
 		Next 
