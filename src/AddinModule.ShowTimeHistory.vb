@@ -1524,7 +1524,7 @@ Partial Public Class AddinModule
 					TheChart.SeriesCollection().NewSeries()
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).XValues = TheXArray
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).Values = TheYArray
-					' xlMarkerStylePlus
+					' xlMarkerStyleDiamond
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).MarkerStyle = 2
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).MarkerBackgroundColor = RGB(255, 0, 0)
 					TheChart.SeriesCollection(CntU + CntHj + CntHi + CntW + 2 + CntFr + CntFy + CntFx + CntM + CntKr + CntKy + CntKx + CntLB + CntLA + CntPy + CntPx + NumBeams).MarkerForegroundColor = RGB(0, 0, 0)
