@@ -67,7 +67,7 @@ Partial Public Class AddinModule
         Dim pos_x_min As Double
         Dim pos_y_min As Double
         Dim disp As Double()
-        Dim strResult As String
+        Dim strMessage As String
         Dim Chart As Excel.ChartObjects
         Dim ChartObject As Excel.ChartObject
         Dim I_ As Integer
@@ -97,9 +97,9 @@ Partial Public Class AddinModule
         If r.Cells(3, 2).Value = "Modal 2D Frame Module" Then
 
         Else
-            strResult = "Modal 2D Frame Module template needs to be loaded."
+            strMessage = "Modal 2D Frame Module template needs to be loaded."
             title = "Modal 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
             GoTo 100
         End If
 
@@ -107,9 +107,9 @@ Partial Public Class AddinModule
         For I = 0 To 8
             If IsNumeric(r.Cells(6, 2 + I).Value) Then
             Else
-                strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+                strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
                 title = "Static 2D Frame"
-                MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+                MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
                 GoTo 100
             End If
         Next
@@ -118,9 +118,9 @@ Partial Public Class AddinModule
         For I = 0 To 2
             If IsNumeric(r.Cells(37, 2 + I).Value) Then
             Else
-                strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+                strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
                 title = "Static 2D Frame"
-                MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+                MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
                 GoTo 100
             End If
         Next
@@ -128,44 +128,44 @@ Partial Public Class AddinModule
         ' Each header mismatch shows a message and falls through to label 100 without drawing.
         If r.Cells(5, 3).Value <> "node i" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(3, 16).Value <> "About" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(5, 7).Value <> "E" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(5, 8).Value <> "I" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(36, 2).Value <> "Node #" Then
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(36, 3).Value <> "x" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         ElseIf r.Cells(36, 4).Value <> "y" Then
 
-            strResult = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
+            strMessage = "Beam template needs to be loaded; or it has" & Chr(13) & Chr(10) & "been changed and needs to be reloaded; or" & Chr(13) & Chr(10) & "there is insufficient beam data"
             title = "Static 2D Frame"
-            MsgBox(strResult, MsgBoxStyle.OkOnly, title)
+            MsgBox(strMessage, MsgBoxStyle.OkOnly, title)
 
         Else
             ' Non-numeric cells in the element table (rows 6 to 35, columns B to P) are cleared.
@@ -1198,9 +1198,9 @@ Partial Public Class AddinModule
 ' was turned off before reading.
 ErrHandler:
 
-        strResult = "Input Error"
+        strMessage = "Input Error"
         title = "Static 2D Frame"
-        MsgBox(strResult, MsgBoxStyle.Critical, title)
+        MsgBox(strMessage, MsgBoxStyle.Critical, title)
         ExcelApp.ScreenUpdating = True
 
     End Sub
