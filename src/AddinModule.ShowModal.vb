@@ -10,8 +10,8 @@ Partial Public Class AddinModule
 #Region " Code written by the developer "
 
     Private Sub ShowModal2DFrame()
-        Dim ChartWidth As Integer
         Dim ChartHeight As Integer
+        Dim ChartWidth As Integer
         Dim shift As Double
         Dim A_L As Double()
         Dim A As Double
@@ -68,7 +68,7 @@ Partial Public Class AddinModule
         Dim pos_y_min As Double
         Dim disp As Double()
         Dim strMessage As String
-        Dim Chart As Excel.ChartObjects
+        Dim ChartObjs As Excel.ChartObjects
         Dim ChartObject As Excel.ChartObject
         Dim I_ As Integer
         Dim K_ As Integer
@@ -423,24 +423,24 @@ Partial Public Class AddinModule
             WS.ChartObjects("Modal 2D Frame Model").Delete()
 
             'Draw model of frame; set up chart
-            Chart = WS.ChartObjects()
+            ChartObjs = WS.ChartObjects()
             ' Error handling is Resume Next from here on. If no old chart exists, the delete above
             ' is skipped silently, and so is any failing chart call below; none of them reach
             ' ErrHandler.
             If Abs(pos_y_max - pos_y_min) >= Abs(pos_x_max - pos_x_min) Then
-                ChartWidth = 400
-                ' ChartHeight holds the horizontal size and ChartWidth the vertical one, matching
-                ' the width-then-height order of Chart.Add. The longer span gets 400 points and
+                ChartHeight = 400
+                ' ChartWidth holds the horizontal size and ChartHeight the vertical one, matching
+                ' the width-then-height order of ChartObjs.Add. The longer span gets 400 points and
                 ' the other gets the same ratio, with a floor of 150. Example: x span 20, y span 5
-                ' gives ChartHeight 400 and ChartWidth 100, which is raised to 150.
-                ChartHeight = CType(400 * (pos_x_max - pos_x_min) / (pos_y_max - pos_y_min), Integer)
-                If ChartHeight < 150 Then ChartHeight = 150
+                ' gives ChartWidth 400 and ChartHeight 100, which is raised to 150.
+                ChartWidth = CType(400 * (pos_x_max - pos_x_min) / (pos_y_max - pos_y_min), Integer)
+                If ChartWidth < 150 Then ChartWidth = 150
             End If
 
             If Abs(pos_x_max - pos_x_min) > Abs(pos_y_max - pos_y_min) Then
-                ChartHeight = 400
-                ChartWidth = CType(400 * (pos_y_max - pos_y_min) / (pos_x_max - pos_x_min), Integer)
-                If ChartWidth < 150 Then ChartWidth = 150
+                ChartWidth = 400
+                ChartHeight = CType(400 * (pos_y_max - pos_y_min) / (pos_x_max - pos_x_min), Integer)
+                If ChartHeight < 150 Then ChartHeight = 150
             End If
 
             ChartLeft = 0
@@ -450,7 +450,7 @@ Partial Public Class AddinModule
                 ChartLeft = ChartLeft + r(1, I).Width
             Next
 
-            ChartObject = Chart.Add(ChartLeft, 25, ChartHeight, ChartWidth) 'position chart based on columns
+            ChartObject = ChartObjs.Add(ChartLeft, 25, ChartWidth, ChartHeight) 'position chart based on columns
             ChartVal = ChartObject.Chart ' set up chart
             With ChartVal
                 .Parent.Name = "Modal 2D Frame Model" 'name the chart
@@ -1081,11 +1081,11 @@ Partial Public Class AddinModule
         For I = 1 To 17
             LeftWidth = LeftWidth + r(1, I).Width
         Next
-        ' ChartHeight is the chart's horizontal extent here, so ChartRight is the chart's right
-        ' edge plus a 25 point margin. If a check failed before sizing, ChartHeight is still 0, so
+        ' ChartWidth is the chart's horizontal extent here, so ChartRight is the chart's right
+        ' edge plus a 25 point margin. If a check failed before sizing, ChartWidth is still 0, so
         ' the view goes to the first column past column Q whose right edge is more than 25 points
         ' beyond column Q.
-        ChartRight = LeftWidth + ChartHeight + 25
+        ChartRight = LeftWidth + ChartWidth + 25
 
         ColPos = LeftWidth
 
