@@ -59,7 +59,7 @@ Partial Public Class AddinModule
         Dim w_max As Double
         Dim cx_C As Double
         Dim k_max As Double
-        Dim L_downMAX As Double
+        Dim span_max As Double
         Dim pos_x_max As Double
         Dim pos_y_max As Double
         Dim cy_C As Double
@@ -308,7 +308,7 @@ Partial Public Class AddinModule
             Next
             A = A / L_
 
-            L_downMAX = 0
+            span_max = 0
             ' Second pass over the elements. It rereads the node numbers and rejects values of 0
             ' or less and i equal to j. The first pass checked only the upper bound against K_.
             For I = 1 To L_ ' establish right/left & up/down connectivity
@@ -407,13 +407,13 @@ Partial Public Class AddinModule
                 pos_y_max = pos_y_min + 0.1 * Abs(pos_x_max - pos_x_min)
             End If
             'Find largest drawing dimension
-            If L_downMAX < Abs(pos_x_max - pos_x_min) Then
-                ' L_downMAX is the larger span and the base unit for every symbol size and for the
+            If span_max < Abs(pos_x_max - pos_x_min) Then
+                ' span_max is the larger span and the base unit for every symbol size and for the
                 ' axis margins.
-                L_downMAX = Abs(pos_x_max - pos_x_min)
+                span_max = Abs(pos_x_max - pos_x_min)
             End If
-            If L_downMAX < Abs(pos_y_max - pos_y_min) Then
-                L_downMAX = Abs(pos_y_max - pos_y_min)
+            If span_max < Abs(pos_y_max - pos_y_min) Then
+                span_max = Abs(pos_y_max - pos_y_min)
             End If
 
             'set up model of frame
@@ -561,10 +561,10 @@ Partial Public Class AddinModule
             For I = 1 To K_
                 If spring_x(I) <> 0 Then
                     n_kx = n_kx + 1
-                    ' Spring unit = 0.1 * L_downMAX / 6, so a spring reaches 6 units, exactly 10%
-                    ' of L_downMAX. This matches the 10% axis margin. Example: L_downMAX 12 gives
+                    ' Spring unit = 0.1 * span_max / 6, so a spring reaches 6 units, exactly 10%
+                    ' of span_max. This matches the 10% axis margin. Example: span_max 12 gives
                     ' a unit of 0.2 and a spring 1.2 long.
-                    pos_x_node = 0.1 * L_downMAX / 6
+                    pos_x_node = 0.1 * span_max / 6
                     ' The x spring points right for nodes in the right half of the bounding box
                     ' and left otherwise, so it points away from the frame. Points 6 to 8 form the
                     ' ground bar at the far end.
@@ -631,7 +631,7 @@ Partial Public Class AddinModule
             For I = 1 To K_
                 If spring_y(I) <> 0 Then
                     n_ky = n_ky + 1
-                    pos_x_node = 0.1 * L_downMAX / 6
+                    pos_x_node = 0.1 * span_max / 6
                     ' The y spring points up for nodes in the upper half and down otherwise. It
                     ' uses the same nine-point zigzag, turned vertical.
                     If node_y(I) >= (pos_y_max + pos_y_min) / 2 Then
@@ -717,8 +717,8 @@ Partial Public Class AddinModule
                 If spring_r(I) <> 0 Then
                     n_kr = n_kr + 1
                     ' The rotational spring symbol has 17 points around the node and reaches 1.6
-                    ' units, about 6.7% of L_downMAX, so it stays inside the axis margin.
-                    pos_x_node = 0.25 * L_downMAX / 6
+                    ' units, about 6.7% of span_max, so it stays inside the axis margin.
+                    pos_x_node = 0.25 * span_max / 6
                     pos_y(0) = node_y(I) + 1.5 * pos_x_node
                     pos_y(1) = node_y(I) + 0.5 * pos_x_node
                     pos_y(2) = node_y(I) + pos_x_node
@@ -783,7 +783,7 @@ Partial Public Class AddinModule
             For I = 1 To K_
                 If force_x(I) <> -0.0123456789 Then
                     n_fx = n_fx + 1
-                    pos_x_node = 0.25 * L_downMAX / 6
+                    pos_x_node = 0.25 * span_max / 6
                     ' The sign of the stored value shifts the x force symbol by half a unit. A
                     ' value of 0 leaves it at the node. The symbol is a bar through the node and a
                     ' chevron to its left.
@@ -827,7 +827,7 @@ Partial Public Class AddinModule
             For I = 1 To K_
                 If force_y(I) <> -0.0123456789 Then
                     n_fy = n_fy + 1
-                    pos_x_node = 0.25 * L_downMAX / 6
+                    pos_x_node = 0.25 * span_max / 6
                     ' The y force symbol is the same as the x one, turned: a horizontal bar and a
                     ' chevron below it, shifted by the sign of the value.
                     If force_y(I) = 0 Then shift = 0
@@ -871,7 +871,7 @@ Partial Public Class AddinModule
             For I = 1 To K_
                 If moment(I) <> -0.0123456789 Then
                     n_m = n_m + 1
-                    pos_x_node = 0.25 * L_downMAX / 6
+                    pos_x_node = 0.25 * span_max / 6
                     ' The moment symbol is a three-point line across the node. With shift 0 it
                     ' lies flat.
                     If moment(I) = 0 Then shift = 0
@@ -933,8 +933,8 @@ Partial Public Class AddinModule
                 If conc_weight(I) <> 0 Then
                     n_w = n_w + 1
                     ' The weight symbol is a closed five-point square 2 units wide, with unit =
-                    ' 0.2 * L_downMAX / 6.
-                    pos_x_node = 0.2 * L_downMAX / 6
+                    ' 0.2 * span_max / 6.
+                    pos_x_node = 0.2 * span_max / 6
                     pos_y(0) = node_y(I) + pos_x_node
                     pos_y(1) = node_y(I) - pos_x_node
                     pos_y(2) = node_y(I) - pos_x_node
@@ -959,13 +959,13 @@ Partial Public Class AddinModule
             n_hi = 0
             ReDim pos_x(0), pos_y(0)
             For I = 1 To L_
-                ' A 1 in column D marks a hinge at end i. The marker sits 4% of L_downMAX from
-                ' node i along the element toward node j. Example: L_downMAX 20 puts it 0.8 along
+                ' A 1 in column D marks a hinge at end i. The marker sits 4% of span_max from
+                ' node i along the element toward node j. Example: span_max 20 puts it 0.8 along
                 ' the element.
                 If r.Cells(5 + I, 4).Value = 1 Then
                     n_hi = n_hi + 1
-                    ofs_x = 0.04 * L_downMAX * pos_x_a(I)
-                    ofs_y = 0.04 * L_downMAX * pos_y_a(I)
+                    ofs_x = 0.04 * span_max * pos_x_a(I)
+                    ofs_y = 0.04 * span_max * pos_y_a(I)
 
                     ' If the element is shorter than the offset, the marker falls back onto the
                     ' node so it never passes the far end.
@@ -996,8 +996,8 @@ Partial Public Class AddinModule
                 ' moves from node j back toward node i.
                 If r.Cells(5 + I, 6).Value = 1 Then
                     n_hj = n_hj + 1
-                    ofs_x = 0.04 * L_downMAX * pos_x_a(I)
-                    ofs_y = 0.04 * L_downMAX * pos_y_a(I)
+                    ofs_x = 0.04 * span_max * pos_x_a(I)
+                    ofs_y = 0.04 * span_max * pos_y_a(I)
 
                     If Length(I) < (ofs_x ^ 2 + ofs_y ^ 2) ^ 0.5 Then
                         ofs_x = 0
@@ -1051,10 +1051,10 @@ Partial Public Class AddinModule
                 .MinorTickMark = 0
                 .Border.LineStyle = True
                 CType(Xaxis1, Object).ExcelAxisGroup.xlPrimary.Format = False
-                ' The axes extend 10% of L_downMAX past the nodes, so the longest symbols, the x
+                ' The axes extend 10% of span_max past the nodes, so the longest symbols, the x
                 ' and y springs, fit exactly.
-                .MaximumScale = pos_x_max + 0.1 * L_downMAX
-                .MinimumScale = pos_x_min - 0.1 * L_downMAX
+                .MaximumScale = pos_x_max + 0.1 * span_max
+                .MinimumScale = pos_x_min - 0.1 * span_max
             End With
 
             Yaxis1 = CType(ChartVal.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary), Excel.Axis)
@@ -1065,8 +1065,8 @@ Partial Public Class AddinModule
                 .MinorTickMark = 0
                 .Border.LineStyle = True
                 CType(Yaxis1, Object).ExcelAxisGroup.xlPrimary.Format = False
-                .MaximumScale = pos_y_max + 0.1 * L_downMAX
-                .MinimumScale = pos_y_min - 0.1 * L_downMAX
+                .MaximumScale = pos_y_max + 0.1 * span_max
+                .MinimumScale = pos_y_min - 0.1 * span_max
             End With
             ChartVal.HasLegend = False
         End If
