@@ -14,7 +14,7 @@ Partial Public Class AddinModule
         Dim ChartWidth As Integer
         Dim shift As Double
         Dim A_L As Double()
-        Dim A As Double
+        Dim EI_average As Double
         Dim k_average As Double
         Dim Xaxis1 As Excel.Axis
         Dim Yaxis1 As Excel.Axis
@@ -45,7 +45,7 @@ Partial Public Class AddinModule
         Dim moment As Double()
         Dim force_x As Double()
         Dim force_y As Double()
-        Dim A_cx As Double()
+        Dim EI As Double()
         Dim l_i As Integer()
         Dim l_j As Integer()
         Dim ccw As Double()
@@ -57,12 +57,12 @@ Partial Public Class AddinModule
         Dim delta_x As Double()
         Dim delta_y As Double()
         Dim w_max As Double
-        Dim cx_C As Double
+        Dim EI_max As Double
         Dim k_max As Double
         Dim span_max As Double
         Dim pos_x_max As Double
         Dim pos_y_max As Double
-        Dim cy_C As Double
+        Dim EI_min As Double
         Dim k_min As Double
         Dim pos_x_min As Double
         Dim pos_y_min As Double
@@ -223,7 +223,7 @@ Partial Public Class AddinModule
                 End If
             End While
             L_ = I_
-            ReDim l_i(L_), l_j(L_), Length(L_), delta_x(L_), delta_y(L_), density(L_), ccw(L_), c1_i(L_), c1_j(L_), A_cx(L_), A_L(L_), A_s(L_), A_cy(L_), pos_x_a(L_), pos_y_a(L_), elastic_modulus(L_), moment_inertia(L_)
+            ReDim l_i(L_), l_j(L_), Length(L_), delta_x(L_), delta_y(L_), density(L_), ccw(L_), c1_i(L_), c1_j(L_), EI(L_), A_L(L_), A_s(L_), A_cy(L_), pos_x_a(L_), pos_y_a(L_), elastic_modulus(L_), moment_inertia(L_)
             count = 0
 
             'find out node x & y coordinates
@@ -277,7 +277,7 @@ Partial Public Class AddinModule
                 If I > 1 Then If moment_inertia(I) = 0 Then moment_inertia(I) = moment_inertia(I - 1)
                 ' EI drives only the line weight of the element. Example: E = 3e7 and I = 2 give
                 ' 6e7. With E fixed, EI always lies between 3e7 and 3e8.
-                A_cx(I) = elastic_modulus(I) * moment_inertia(I)
+                EI(I) = elastic_modulus(I) * moment_inertia(I)
 
                 A_L(I) = CType(r.Cells(5 + I, 9).Value, System.Double)
                 ' A blank or zero load factor takes the previous element's value. The first
@@ -297,16 +297,16 @@ Partial Public Class AddinModule
 
             Next
 
-            ' cx_C holds the largest EI, cy_C the smallest, and A their mean.
-            cx_C = A_cx(1) 'max stiffness
-            cy_C = A_cx(1) 'min stiffness
-            A = 0
+            ' EI_max holds the largest EI, EI_min the smallest, and EI_average their mean.
+            EI_max = EI(1) 'max stiffness
+            EI_min = EI(1) 'min stiffness
+            EI_average = 0
             For I = 1 To L_
-                If cx_C < A_cx(I) Then cx_C = A_cx(I)
-                If cy_C > A_cx(I) Then cy_C = A_cx(I)
-                A = A + A_cx(I)
+                If EI_max < EI(I) Then EI_max = EI(I)
+                If EI_min > EI(I) Then EI_min = EI(I)
+                EI_average = EI_average + EI(I)
             Next
-            A = A / L_
+            EI_average = EI_average / L_
 
             span_max = 0
             ' Second pass over the elements. It rereads the node numbers and rejects values of 0
@@ -483,9 +483,9 @@ Partial Public Class AddinModule
                 ' Elements are weighted by EI against the mean and the extremes. Example: EI
                 ' values 3e7, 6e7 and 3e8 give mean 1.3e8, a lower threshold of 8e7 and an upper
                 ' threshold of 2.15e8. The line weights are then 1, 1 and 5 points.
-                If A_cx(I) < (A + cy_C) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 1.0F
-                If A_cx(I) >= (A + cy_C) / 2 And A_cx(I) <= (A + cx_C) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 3.0F
-                If A_cx(I) > (A + cx_C) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 5.0F
+                If EI(I) < (EI_average + EI_min) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 1.0F
+                If EI(I) >= (EI_average + EI_min) / 2 And EI(I) <= (EI_average + EI_max) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 3.0F
+                If EI(I) > (EI_average + EI_max) / 2 Then ChartVal.SeriesCollection(I).Format.Line.Weight = 5.0F
                 ChartVal.SeriesCollection(I).Border.Color = RGB(0, 0, 0)
                 ChartVal.SeriesCollection(I).ApplyDataLabels(AutoText:=True, LegendKey:=False, _
                     ShowSeriesName:=False, ShowCategoryName:=True, ShowValue:=False, _
