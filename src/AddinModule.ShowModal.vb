@@ -192,8 +192,8 @@ Partial Public Class AddinModule
 
             ExcelApp.ScreenUpdating = False
 
-            Dim Worksheeti As String
-            Worksheeti = WS.Name
+            Dim WorksheetName As String
+            WorksheetName = WS.Name
 
             'find out how many nodes there are
             '*********************************
