@@ -511,7 +511,7 @@ Partial Public Class AddinModule
                 End With
                 ' -4108 centres the labels on their points. The node labels are filled yellow and
                 ' the element label white.
-                ChartVal.SeriesCollection(I).DataLabels.Position = -4108
+                ChartVal.SeriesCollection(I).DataLabels.Position = Excel.XlDataLabelPosition.xlLabelPositionCenter
                 ChartVal.SeriesCollection(I).DataLabels(1).Format.Fill.Forecolor.RGB = RGB(255, 255, 0) 'yellow
                 ChartVal.SeriesCollection(I).DataLabels(3).Format.Fill.Forecolor.RGB = RGB(255, 255, 0) 'yellow
             Next
