@@ -509,7 +509,7 @@ Partial Public Class AddinModule
                     .ForeColor.RGB = RGB(255, 255, 255) 'white
                     .Transparency = 0
                 End With
-                ' -4108 centres the labels on their points. The node labels are filled yellow and
+                ' xlLabelPositionCenter centres the labels on their points. The node labels are filled yellow and
                 ' the element label white.
                 ChartVal.SeriesCollection(I).DataLabels.Position = Excel.XlDataLabelPosition.xlLabelPositionCenter
                 ChartVal.SeriesCollection(I).DataLabels(1).Format.Fill.Forecolor.RGB = RGB(255, 255, 0) 'yellow
