@@ -31,10 +31,10 @@ Partial Public Class AddinModule
         ws = ExcelApp.ActiveSheet
         rng = ws.Range("A1")
         Dim strTitle As String
-        Dim strTime As String
-        Dim vbTime As VB.MsgBoxResult
-        Dim vbTimeType As VB.MsgBoxStyle
-        Dim vbTimeTitle As String
+        Dim strMessage As String
+        Dim response As VB.MsgBoxResult
+        Dim style As VB.MsgBoxStyle
+        Dim title As String
 
         ' Cells(3, 2) counts from A1, so the title comes from B3 of the active sheet. An empty
         ' cell matches no title and ends in the message below.
@@ -50,10 +50,10 @@ Partial Public Class AddinModule
         ElseIf strTitle = "Time History Excitation 2D Frame Module" Then
             ShowTimeHistoryExcitation2DFrame()
         Else
-            strTime = "2D Frame module title not recognized.  Please check."
-            vbTimeType = MsgBoxStyle.OkOnly
-            vbTimeTitle = "2D Frame"
-            vbTime = MsgBox(strTime, vbTimeType, vbTimeTitle)
+            strMessage = "2D Frame module title not recognized.  Please check."
+            style = MsgBoxStyle.OkOnly
+            title = "2D Frame"
+            response = MsgBox(strMessage, style, title)
         End If
     End Sub
 #End Region
