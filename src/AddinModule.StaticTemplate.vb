@@ -9,10 +9,10 @@ Partial Public Class AddinModule
         Dim Response As Microsoft.VisualBasic.MsgBoxResult
         Dim DefCount As Integer
 
-        Dim frm2 As Excel.Worksheet = ExcelApp.ActiveSheet
+        Dim Sheet As Excel.Worksheet = ExcelApp.ActiveSheet
 
         '  Gives a message if another module data exists on the worksheet
-        With frm2
+        With Sheet
 
             NumNodes = 100
             NumSegments = 100
@@ -140,16 +140,16 @@ Partial Public Class AddinModule
 
 UpdateSheet:
         '  Clear the old comment that no longer applies
-        With frm2
+        With Sheet
             ' AddComment raises an error on a cell that already has a comment, so P3 is cleared
             ' first. Clear also removes its value and format, which are rewritten below.
-            ' Application.Range resolves against the active sheet, which is frm2.
-            Dim myrange As Excel.Range = frm2.Application.Range("P3:P3")
+            ' Application.Range resolves against the active sheet, which is Sheet.
+            Dim myrange As Excel.Range = Sheet.Application.Range("P3:P3")
             myrange.Cells.Clear()
         End With
 
         '  Add notes
-        With frm2
+        With Sheet
             ' P3 is row 3, column 16 counted from A1.
             .Range("A1").Cells(3, 16).Value = "About"
             .Range("A1").Cells(3, 16).Font.Bold = True
@@ -171,7 +171,7 @@ UpdateSheet:
             End With
 
             '  Color each of the input/job information cells 
-            Dim myRange1 As Excel.Range = frm2.Application.Range("Q67:Q77")
+            Dim myRange1 As Excel.Range = Sheet.Application.Range("Q67:Q77")
             ' Q67:Q77 is emptied of values, formats and comments on every run.
             myRange1.Cells.Clear()
             ' This shades I3 through O3 with ColorIndex 15, a gray in the default palette.
