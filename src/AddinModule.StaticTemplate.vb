@@ -22,13 +22,13 @@ Partial Public Class AddinModule
             ' B3 holds the module title. Any of the four 2D frame module titles triggers the offer
             ' to reuse the existing sheet.
             If CStr(.Range("A1").Cells(3, 2).Value) = "Static 2D Frame Module" Then
-                Dim x As String = "Do you want to use the current 2D frame static module data?" + vbCrLf + vbCrLf + _
+                Dim Msg As String = "Do you want to use the current 2D frame static module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
                                   "'cancel' will not change the worksheet"
-                Dim y As MsgBoxStyle = vbYesNoCancel
-                Dim z As String = "2D Frame Template"
-                Response = MsgBox(x, y, z)
+                Dim Style As MsgBoxStyle = vbYesNoCancel
+                Dim Title As String = "2D Frame Template"
+                Response = MsgBox(Msg, Style, Title)
                 ' Yes and No both jump to UpdateSheet, which skips General2DFrameTemplate. The
                 ' layout already on the sheet is reused, and only results, charts and, for No,
                 ' input are cleared.
@@ -53,13 +53,13 @@ Partial Public Class AddinModule
             ' A modal sheet is converted in place. Either Yes or No overwrites its title with the
             ' static title, so the other module no longer recognizes it.
             If CStr(.Range("A1").Cells(3, 2).Value) = "Modal 2D Frame Module" Then
-                Dim x As String = "Do you want to use the current 2D frame modal module data?" + vbCrLf + vbCrLf + _
+                Dim Msg As String = "Do you want to use the current 2D frame modal module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
                                   "'cancel' will not change the worksheet"
-                Dim y As MsgBoxStyle = vbYesNoCancel
-                Dim z As String = "2D Frame Template"
-                Response = MsgBox(x, y, z)
+                Dim Style As MsgBoxStyle = vbYesNoCancel
+                Dim Title As String = "2D Frame Template"
+                Response = MsgBox(Msg, Style, Title)
                 If Response = vbYes Then
                     .Range("A1").Cells(3, 2).Value = "Static 2D Frame Module"
                     ClearPriorResults()
@@ -79,13 +79,13 @@ Partial Public Class AddinModule
             ' Each branch above either jumps or exits, so this check is reached only when B3
             ' matched none of the earlier titles.
             If CStr(.Range("A1").Cells(3, 2).Value) = "Harmonic Excitation 2D Frame Module" Then
-                Dim x As String = "Do you want to use the current 2D frame harmonic excitation module data?" + vbCrLf + vbCrLf + _
+                Dim Msg As String = "Do you want to use the current 2D frame harmonic excitation module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
                                   "'cancel' will not change the worksheet"
-                Dim y As MsgBoxStyle = vbYesNoCancel
-                Dim z As String = "2D Frame Template"
-                Response = MsgBox(x, y, z)
+                Dim Style As MsgBoxStyle = vbYesNoCancel
+                Dim Title As String = "2D Frame Template"
+                Response = MsgBox(Msg, Style, Title)
                 If Response = vbYes Then
                     .Range("A1").Cells(3, 2).Value = "Static 2D Frame Module"
                     ClearPriorResults()
@@ -103,13 +103,13 @@ Partial Public Class AddinModule
             End If
 
             If CStr(.Range("A1").Cells(3, 2).Value) = "Time History Excitation 2D Frame Module" Then
-                Dim x As String = "Do you want to use the current 2D frame transient module data?" + vbCrLf + vbCrLf + _
+                Dim Msg As String = "Do you want to use the current 2D frame transient module data?" + vbCrLf + vbCrLf + _
                                   "'yes' will clear previous results but keep the input" + vbCrLf + _
                                   "'no' will clear previous results and input" + vbCrLf + _
                                   "'cancel' will not change the worksheet"
-                Dim y As MsgBoxStyle = vbYesNoCancel
-                Dim z As String = "2D Frame Template"
-                Response = MsgBox(x, y, z)
+                Dim Style As MsgBoxStyle = vbYesNoCancel
+                Dim Title As String = "2D Frame Template"
+                Response = MsgBox(Msg, Style, Title)
                 If Response = vbYes Then
                     .Range("A1").Cells(3, 2).Value = "Static 2D Frame Module"
                     ClearPriorResults()
