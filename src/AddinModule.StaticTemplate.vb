@@ -157,8 +157,8 @@ UpdateSheet:
             ' -4108 is the Excel constant for centered alignment.
             .Range("A1").Cells(3, 16).HorizontalAlignment = -4108
             .Range("A1").Cells(3, 16).ShrinkToFit = True
-            Dim FramNot = .Range("A1").Cells(3, 16).AddComment
-            With FramNot
+            Dim AboutNote = .Range("A1").Cells(3, 16).AddComment
+            With AboutNote
                 ' The comment is hidden, so the note appears only while the pointer rests on P3.
                 .Visible = False
                 ' Shape sizes are in points, giving a 475 by 275 box that is large enough for the
