@@ -7,7 +7,7 @@ Partial Public Class AddinModule
 
         Dim NumNodes As Integer, NumSegments As Integer, ExLenFact As Integer
         Dim Response As Microsoft.VisualBasic.MsgBoxResult
-        Dim DefCount As Integer
+        Dim ExitTrigger As Integer
 
         Dim Sheet As Excel.Worksheet = ExcelApp.ActiveSheet
 
@@ -128,11 +128,11 @@ Partial Public Class AddinModule
 
             ' This point is reached only when B3 holds none of the four titles, so a blank or
             ' unrelated sheet gets the full shared template layout.
-            DefCount = 0
-            Call General2DFrameTemplate(DefCount)
+            ExitTrigger = 0
+            Call General2DFrameTemplate(ExitTrigger)
             ' A value of 1 after the template setup stops here, before the title, note or shading
             ' are written.
-            If DefCount = 1 Then Exit Sub
+            If ExitTrigger = 1 Then Exit Sub
 
             .Range("A1").Cells(3, 2).Value = "Static 2D Frame Module"
 
