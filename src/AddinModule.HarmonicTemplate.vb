@@ -153,7 +153,7 @@ FormatSheet:
         data.Cells(3, 16).Font.Bold = True
         data.Cells(3, 16).Interior.ColorIndex = 15
         ' -4108 is xlCenter.
-        data.Cells(3, 16).HorizontalAlignment = -4108
+        data.Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
         data.Cells(3, 16).ShrinkToFit = True
 
         Dim hfaire As Object
@@ -192,7 +192,7 @@ FormatSheet:
 
         For i = 6 To 35
             For j = 11 To 12
-                data.Cells(i, j).Interior.ColorIndex = -4142 ' no fill
+                data.Cells(i, j).Interior.ColorIndex = Excel.Constants.xlNone ' no fill
             Next j
         Next i
 
@@ -201,7 +201,7 @@ FormatSheet:
             ' Columns H to J are cleared first so that only column J ends up gray after the next
             ' loop. Swapping the two loops would leave J unfilled.
             For j = 8 To 10
-                data.Cells(i, j).Interior.ColorIndex = -4142 ' no fill
+                data.Cells(i, j).Interior.ColorIndex = Excel.Constants.xlNone ' no fill
             Next j
         Next i
 
@@ -211,16 +211,16 @@ FormatSheet:
 
         For i = 37 To 66
             For j = 15 To 16
-                data.Cells(i, j).Interior.ColorIndex = -4142  ' no fill
+                data.Cells(i, j).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
             Next j
         Next i
 
         ' Header row 3 keeps only J shaded. I, K, L, M and O are cleared. P was styled above.
-        data.Cells(3, 9).Interior.ColorIndex = -4142  ' no fill
-        data.Cells(3, 11).Interior.ColorIndex = -4142  ' no fill
-        data.Cells(3, 12).Interior.ColorIndex = -4142  ' no fill
-        data.Cells(3, 13).Interior.ColorIndex = -4142  ' no fill
-        data.Cells(3, 15).Interior.ColorIndex = -4142  ' no fill
+        data.Cells(3, 9).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
+        data.Cells(3, 11).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
+        data.Cells(3, 12).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
+        data.Cells(3, 13).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
+        data.Cells(3, 15).Interior.ColorIndex = Excel.Constants.xlNone  ' no fill
         data.Cells(3, 10).Interior.ColorIndex = 15 ' gray
 
     End Sub

@@ -155,7 +155,7 @@ UpdateSheet:
             .Range("A1").Cells(3, 16).Font.Bold = True
             .Range("A1").Cells(3, 16).Interior.ColorIndex = 15
             ' -4108 is the Excel constant for centered alignment.
-            .Range("A1").Cells(3, 16).HorizontalAlignment = -4108
+            .Range("A1").Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
             .Range("A1").Cells(3, 16).ShrinkToFit = True
             Dim AboutNote = .Range("A1").Cells(3, 16).AddComment
             With AboutNote
@@ -198,7 +198,7 @@ UpdateSheet:
             ' any shading there, whatever the heading says.
             For iii = 6 To 35
                 For iv = 11 To 16
-                    .Range("A1").Cells(iii, iv).Interior.ColorIndex = -4142
+                    .Range("A1").Cells(iii, iv).Interior.ColorIndex = Excel.Constants.xlNone
                 Next
             Next
 
@@ -208,7 +208,7 @@ UpdateSheet:
                 ' Rows 37 to 66 in columns H through J also have their fill removed, so they stay
                 ' unshaded next to the gray O and P columns.
                 For iiv = 8 To 10
-                    .Range("A1").Cells(iiii, iiv).Interior.ColorIndex = -4142
+                    .Range("A1").Cells(iiii, iiv).Interior.ColorIndex = Excel.Constants.xlNone
                 Next
             Next
         End With

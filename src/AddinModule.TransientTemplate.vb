@@ -162,7 +162,7 @@ FormatSheet:
         ' ColorIndex 15 is grey in the default palette and marks cells the module owns.
         RngMod.Cells(3, 16).Interior.ColorIndex = 15
         ' -4108 is xlCenter.
-        RngMod.Cells(3, 16).HorizontalAlignment = -4108
+        RngMod.Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
         RngMod.Cells(3, 16).ShrinkToFit = True
         'Add in instructions
         With RngMod.Cells(3, 16).AddComment
@@ -226,14 +226,14 @@ FormatSheet:
         ' ColorIndex -4142 is xlColorIndexNone, which removes the fill instead of painting white.
         For ii = 6 To 35
             For jj = 11 To 12
-                RngMod.Cells(ii, jj).Interior.ColorIndex = -4142
+                RngMod.Cells(ii, jj).Interior.ColorIndex = Excel.Constants.xlNone
             Next jj
         Next ii
 
         'Output Section Of the sheet
         For ii = 37 To 66
             For jj = 8 To 10
-                RngMod.Cells(ii, jj).Interior.ColorIndex = -4142
+                RngMod.Cells(ii, jj).Interior.ColorIndex = Excel.Constants.xlNone
             Next jj
         Next ii
 
@@ -257,10 +257,10 @@ FormatSheet:
         RngMod.Cells(77, 2).Value = "Time"
         RngMod.Cells(77, 3).Value = "P Factor"
         RngMod.Cells(77, 2).Font.Bold = True
-        RngMod.Cells(77, 2).HorizontalAlignment = -4108
+        RngMod.Cells(77, 2).HorizontalAlignment = Excel.Constants.xlCenter
         RngMod.Cells(77, 2).ShrinkToFit = True
         RngMod.Cells(77, 3).Font.Bold = True
-        RngMod.Cells(77, 3).HorizontalAlignment = -4108
+        RngMod.Cells(77, 3).HorizontalAlignment = Excel.Constants.xlCenter
         RngMod.Cells(77, 3).ShrinkToFit = True
 
 
@@ -297,11 +297,11 @@ FormatSheet:
         End With
 
         'Now ID the values that are row and column specific
-        RngMod.Cells(3, 9).Interior.ColorIndex = -4142
-        RngMod.Cells(3, 11).Interior.ColorIndex = -4142
-        RngMod.Cells(3, 12).Interior.ColorIndex = -4142
-        RngMod.Cells(3, 13).Interior.ColorIndex = -4142
-        RngMod.Cells(3, 15).Interior.ColorIndex = -4142
+        RngMod.Cells(3, 9).Interior.ColorIndex = Excel.Constants.xlNone
+        RngMod.Cells(3, 11).Interior.ColorIndex = Excel.Constants.xlNone
+        RngMod.Cells(3, 12).Interior.ColorIndex = Excel.Constants.xlNone
+        RngMod.Cells(3, 13).Interior.ColorIndex = Excel.Constants.xlNone
+        RngMod.Cells(3, 15).Interior.ColorIndex = Excel.Constants.xlNone
         RngMod.Cells(3, 10).Interior.ColorIndex = 15
 
     End Sub
