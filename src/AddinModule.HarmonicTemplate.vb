@@ -15,8 +15,6 @@ Partial Public Class AddinModule
         Dim data As Excel.Range = activeSheet.Range("A1")
 
         ' Dimension variables
-        Dim MaxFreq As Integer = 100
-        Dim MaxForm As Integer = 100
         Dim NoFrame As Integer = 0
         Dim i As Integer
         Dim j As Integer

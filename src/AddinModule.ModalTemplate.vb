@@ -10,7 +10,6 @@ Partial Public Class AddinModule
       Dim excelRange As Excel.Range
       '*****************************************************
       Dim DisplayHeight As Integer, DisplayWidth As Integer
-      Dim Ctrl As AddinExpress.MSO.ADXCommandBarButton
 
       Dim Msg As String ' Declare variables.
       Dim Style As MsgBoxStyle, Title As String
@@ -21,8 +20,6 @@ Partial Public Class AddinModule
       Dim rng As Excel.Range = Sheet.Range("A1")
       DisplayHeight = 100
       DisplayWidth = 100
-      Dim ControlOnOff As Integer = 0
-      Dim i As Integer
       ' Cell B3 holds the marker naming the module that last set up this sheet. Each of the four
       ' known markers gets its own prompt, and every answer except Cancel rewrites it to the modal
       ' marker.
