@@ -154,19 +154,19 @@ FormatSheet:
         data.Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
         data.Cells(3, 16).ShrinkToFit = True
 
-        Dim hfaire As Object
-        hfaire = data.Cells(3, 16).AddComment
+        Dim aboutNote As Object
+        aboutNote = data.Cells(3, 16).AddComment
 
-        With hfaire
+        With aboutNote
             ' Hidden, so the note appears only when the pointer rests on P3.
             .Visible = False
             .Shape.Height = 275
             .Shape.Width = 475
         End With
 
-        hfaire.Shape.TextFrame.Characters.Font.Bold = False
-        hfaire.Shape.TextFrame.Characters.Font.Size = 8
-        hfaire.Text("This module solves the defined 2D frame.  Up to 30 segments can be defined with each having a different elastic modulus, area moment of inertia, and joint conditions.  Each segment can also have a  segment weight.  If the frame has more than one segment with the same elastic modulus, area moment of inertia and area the program will assume that the subsequent segments will have the same value(s) as the previous segment.                                            " & _
+        aboutNote.Shape.TextFrame.Characters.Font.Bold = False
+        aboutNote.Shape.TextFrame.Characters.Font.Size = 8
+        aboutNote.Text("This module solves the defined 2D frame.  Up to 30 segments can be defined with each having a different elastic modulus, area moment of inertia, and joint conditions.  Each segment can also have a  segment weight.  If the frame has more than one segment with the same elastic modulus, area moment of inertia and area the program will assume that the subsequent segments will have the same value(s) as the previous segment.                                            " & _
         "........................................................................................................................................................" & _
         " Discrete boundary conditions of displacements and slopes, concentrated loads, moments, vertical springs and rotational springs can be input in the second set of cells at the user specified node locations.  Concentrated weights can also be input.                                                     " & _
         "........................................................................................................................................................" & _
@@ -179,7 +179,7 @@ FormatSheet:
         " The workbook and worksheet can be saved to any name.  The worksheet is standalone with no other required sheets.  The worksheet can be copied and saved to other workbooks.  Several sheets of the worksheet can be saved into a workbook with different names for a variety of beam configurations with interaction between them if desired.")
 
         ' Drops the late-bound reference to the comment object.
-        hfaire = Nothing
+        aboutNote = Nothing
 
         ' Align Input Cells
         For i = 6 To 35
