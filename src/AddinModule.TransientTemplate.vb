@@ -26,7 +26,7 @@ Partial Public Class AddinModule
         Dim Message, Style, Title As String
         Dim ii, jj As Integer        'Counters
 
-        Dim ProceedFlag As Integer
+        Dim ExitTrigger As Integer
 
         Dim RngDel As Excel.Range
 
@@ -138,12 +138,12 @@ Partial Public Class AddinModule
 
         ' Reset before the call; a value of 1 afterwards stops the setup before B3 is written and
         ' before any formatting.
-        ProceedFlag = 0
+        ExitTrigger = 0
 
         'Template configuration
-        General2DFrameTemplate(ProceedFlag)
+        General2DFrameTemplate(ExitTrigger)
 
-        If ProceedFlag = 1 Then
+        If ExitTrigger = 1 Then
             Exit Sub
         End If
 
