@@ -16,7 +16,7 @@ Partial Public Class AddinModule
         On Error GoTo ErrorHandler
 
         Dim aYNResponse As MsgBoxResult
-        Dim aResponse As String
+        Dim aMessage As String
         Dim aStyle As MsgBoxStyle
         Dim aTitle As String
         Dim aFormDialog As Examples
@@ -35,13 +35,13 @@ Partial Public Class AddinModule
         If (CStr(aRange.Cells(3, 2).value) = "Static 2D Frame Module") Then
             ' Each of the four title checks asks the same question. Only the exact text in B3
             ' decides which block runs.
-            aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
+            aMessage = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
 
             aStyle = MsgBoxStyle.YesNo
             aTitle = "2D Frame Template"
-            aYNResponse = MsgBox(aResponse, aStyle, aTitle)
+            aYNResponse = MsgBox(aMessage, aStyle, aTitle)
 
             ' check the response
             If aYNResponse = MsgBoxResult.Yes Then
@@ -64,13 +64,13 @@ Partial Public Class AddinModule
 
         ' see if the Frame module is already loaded
         If (CStr(aRange.Cells(3, 2).value) = "Modal 2D Frame Module") Then
-            aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
+            aMessage = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
 
             aStyle = MsgBoxStyle.YesNo
             aTitle = "2D Frame Template"
-            aYNResponse = MsgBox(aResponse, aStyle, aTitle)
+            aYNResponse = MsgBox(aMessage, aStyle, aTitle)
 
             ' check the response
             If aYNResponse = MsgBoxResult.Yes Then
@@ -87,13 +87,13 @@ Partial Public Class AddinModule
         ' The harmonic title gets the same prompt, with the same Yes and No paths as the blocks
         ' above.
         If (CStr(aRange.Cells(3, 2).value) = "Harmonic Excitation 2D Frame Module") Then
-            aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
+            aMessage = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
 
             aStyle = MsgBoxStyle.YesNo
             aTitle = "2D Frame Template"
-            aYNResponse = MsgBox(aResponse, aStyle, aTitle)
+            aYNResponse = MsgBox(aMessage, aStyle, aTitle)
 
             ' check the response
             If aYNResponse = MsgBoxResult.Yes Then
@@ -110,13 +110,13 @@ Partial Public Class AddinModule
 
         ' see if the Frame module is already loaded
         If (CStr(aRange.Cells(3, 2).value) = "Time History Excitation 2D Frame Module") Then
-            aResponse = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
+            aMessage = "2D Frame module already loaded. Do you want to continue?" + vbCrLf + vbCrLf + _
             "'yes' will clear current buckle module" + vbCrLf + _
             "'no' will not change the worksheet"
 
             aStyle = MsgBoxStyle.YesNo
             aTitle = "2D Frame Template"
-            aYNResponse = MsgBox(aResponse, aStyle, aTitle)
+            aYNResponse = MsgBox(aMessage, aStyle, aTitle)
 
             ' check the response
             If aYNResponse = MsgBoxResult.Yes Then
@@ -527,10 +527,10 @@ Partial Public Class AddinModule
 ' Every failure, whether in reading B3, laying out a template, drawing or solving, reaches this
 ' one handler with the same message.
 ErrorHandler:
-        aResponse = "Input Error"
+        aMessage = "Input Error"
         aStyle = MsgBoxStyle.Critical
         aTitle = "2D Frame"
-        aYNResponse = MsgBox(aResponse, aStyle, aTitle)
+        aYNResponse = MsgBox(aMessage, aStyle, aTitle)
         ' Screen updating is turned back on here, as it is on the normal exit at label 100.
         ExcelApp.ScreenUpdating = True
         If Not aFormDialog Is Nothing Then aFormDialog.Dispose()
