@@ -77,8 +77,8 @@ Partial Public Class AddinModule
         Dim sheetfca As String
         Dim errStyle As MsgBoxStyle
         Dim flag As Integer
-        Dim FBD As FrameCharts3
-        Dim FBD1 As FrameCharts4
+        Dim modeForm As FrameCharts3
+        Dim controlForm As FrameCharts4
         Dim errTitle As String
         Dim nodeCount As Integer
         Dim totalDof As Integer
@@ -93,21 +93,21 @@ Partial Public Class AddinModule
         Dim Sheet1 As Excel.Worksheet
         Sheet1 = ExcelApp.ActiveSheet
         r = Sheet1.Range("A1")
-        FBD = New FrameCharts3
-        FBD1 = New FrameCharts4
+        modeForm = New FrameCharts3
+        controlForm = New FrameCharts4
         ' Modal results need a mode number from the dialog. CheckBox6 acts as the go-ahead,
         ' and leaving it unchecked exits without drawing. Later boxes override earlier ones,
         ' so with several checked the highest mode wins; with none checked, nothing is drawn.
         If CStr(r.Cells.Item(3, 2).Value) = "Modal 2D Frame Module" Then
-            FBD.ShowDialog()
-            If FBD.CheckBox6.Checked <> True Then
+            modeForm.ShowDialog()
+            If modeForm.CheckBox6.Checked <> True Then
                 GoTo 100
             End If
-            If FBD.CheckBox1.Checked = True Then mode = 1
-            If FBD.CheckBox2.Checked = True Then mode = 2
-            If FBD.CheckBox3.Checked = True Then mode = 3
-            If FBD.CheckBox4.Checked = True Then mode = 4
-            If FBD.CheckBox5.Checked = True Then mode = 5
+            If modeForm.CheckBox1.Checked = True Then mode = 1
+            If modeForm.CheckBox2.Checked = True Then mode = 2
+            If modeForm.CheckBox3.Checked = True Then mode = 3
+            If modeForm.CheckBox4.Checked = True Then mode = 4
+            If modeForm.CheckBox5.Checked = True Then mode = 5
             If mode = 0 Then GoTo 100
         End If
         On Error GoTo 200 'takes care of any bad input or output specification data inputs
@@ -566,8 +566,8 @@ Partial Public Class AddinModule
         ' The modeless form keeps CheckBox1 checked while the animation runs. Unchecking it
         ' stops the animation at the next frame; the DoEvents call at the end of each frame
         ' lets that click be seen.
-        FBD1.CheckBox1.Checked = True
-        FBD1.Show()
+        controlForm.CheckBox1.Checked = True
+        controlForm.Show()
         'scrolls the sheet so that the chart is in view
         chartRight = 0
         idx = 1
@@ -613,7 +613,7 @@ Partial Public Class AddinModule
         'chart animation loop
         For cycle = 1 To 10 * cycles
             For stepIdx = 0 To steps Step stepSize
-                If FBD1.CheckBox1.Checked = False Then
+                If controlForm.CheckBox1.Checked = False Then
                     GoTo 100
                 End If
                 'look up the start row according to the module
@@ -1222,8 +1222,8 @@ Partial Public Class AddinModule
 100:
         ' Normal exit, reached after the animation ends, on a validation message, or when the
         ' user stops or cancels.
-        FBD1.Close()
-        FBD.Dispose()
+        controlForm.Close()
+        modeForm.Dispose()
         Exit Sub
 200:        'error message for input error
         errText = "Input Error"
