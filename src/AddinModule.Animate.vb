@@ -74,7 +74,7 @@ Partial Public Class AddinModule
         Dim errResult As MsgBoxResult
         Dim r As Excel.Range
         Dim pointCount As Integer
-        Dim sheetfca As String
+        Dim sheetName As String
         Dim errStyle As MsgBoxStyle
         Dim flag As Integer
         Dim modeForm As FrameCharts3
@@ -111,7 +111,7 @@ Partial Public Class AddinModule
             If mode = 0 Then GoTo 100
         End If
         On Error GoTo 200 'takes care of any bad input or output specification data inputs
-        sheetfca = Sheet1.Name
+        sheetName = Sheet1.Name
         '======================================================================================================
         'find number of members
         '======================================================================================================
