@@ -175,8 +175,6 @@ Partial Public Class AddinModule
         ' All per-node and per-member arrays are 1-based, and index 0 is left unused.
         Dim nodeX(0 To numNodes) As Double 'node x coordinate
         Dim nodeZ(0 To numNodes) As Double 'node z coordinate
-        Dim dofX(0 To totalDof) As Double
-        Dim dofZ(0 To totalDof) As Double
         Dim nodeI(0 To numElements) As Integer 'node i number
         Dim nodeJ(0 To numElements) As Integer 'node j number
         Dim area(0 To numElements) As Double 'element area
@@ -443,9 +441,6 @@ Partial Public Class AddinModule
         Dim springX(0 To numNodes) As Double 'x-translational spring rate
         Dim springZ(0 To numNodes) As Double 'z-translational spring rate
         Dim springR(0 To numNodes) As Double 'rotational spring rate
-        Dim supportX(0 To numNodes) As Double
-        Dim supportZ(0 To numNodes) As Double
-        Dim supportR(0 To numNodes) As Double
         Dim weight(0 To numNodes) As Double 'concentrated weights
         ' Static and modal results animate 8 frames, stepIdx 0 to 7, scaling the result by 0,
         ' 0.707, 1, 0.707, 0, -0.707, -1 and -0.707. This is one sine cycle sampled every 45
