@@ -148,11 +148,11 @@ Partial Public Class AddinModule
       End If
       ' This is reached only when B3 holds none of the four markers, so a new frame template is
       ' built.
-      Dim RetCode As Integer = 0
-      Call General2DFrameTemplate(RetCode)
+      Dim ExitTrigger As Integer = 0
+      Call General2DFrameTemplate(ExitTrigger)
       ' A return code of 1 aborts before the marker is written, so B3 does not claim a modal sheet
       ' that was never built.
-      If RetCode = 1 Then Exit Sub
+      If ExitTrigger = 1 Then Exit Sub
 
       rng.Cells(3, 2).Value = "Modal 2D Frame Module"
 ' All paths that prepare the sheet meet here. The help note and shading are redone each time.
