@@ -150,7 +150,6 @@ FormatSheet:
         data.Cells(3, 16).Value = "About"
         data.Cells(3, 16).Font.Bold = True
         data.Cells(3, 16).Interior.ColorIndex = 15
-        ' -4108 is xlCenter.
         data.Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
         data.Cells(3, 16).ShrinkToFit = True
 

@@ -154,7 +154,6 @@ UpdateSheet:
             .Range("A1").Cells(3, 16).Value = "About"
             .Range("A1").Cells(3, 16).Font.Bold = True
             .Range("A1").Cells(3, 16).Interior.ColorIndex = 15
-            ' -4108 is the Excel constant for centered alignment.
             .Range("A1").Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
             .Range("A1").Cells(3, 16).ShrinkToFit = True
             Dim AboutNote = .Range("A1").Cells(3, 16).AddComment
@@ -194,7 +193,7 @@ UpdateSheet:
 
             '  Color each of the output charts
             Dim iii As Integer, iv As Integer
-            ' Rows 6 to 35 in columns K through P get fill -4142, which means no fill. This clears
+            ' Rows 6 to 35 in columns K through P get no fill (xlNone). This clears
             ' any shading there, whatever the heading says.
             For iii = 6 To 35
                 For iv = 11 To 16

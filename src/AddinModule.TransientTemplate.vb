@@ -161,7 +161,6 @@ FormatSheet:
 
         ' ColorIndex 15 is grey in the default palette and marks cells the module owns.
         RngMod.Cells(3, 16).Interior.ColorIndex = 15
-        ' -4108 is xlCenter.
         RngMod.Cells(3, 16).HorizontalAlignment = Excel.Constants.xlCenter
         RngMod.Cells(3, 16).ShrinkToFit = True
         'Add in instructions
@@ -223,7 +222,7 @@ FormatSheet:
             Next jj
         Next ii
 
-        ' ColorIndex -4142 is xlColorIndexNone, which removes the fill instead of painting white.
+        ' ColorIndex xlNone removes the fill instead of painting white.
         For ii = 6 To 35
             For jj = 11 To 12
                 RngMod.Cells(ii, jj).Interior.ColorIndex = Excel.Constants.xlNone
